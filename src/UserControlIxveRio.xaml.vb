@@ -1,0 +1,7 @@
+''' <summary>
+''' Interaktionslogik für UserControlIxveRio.xaml
+''' </summary>
+Public Class UserControlIxveRio
+
+
+End Class
