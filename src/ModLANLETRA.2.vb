@@ -55,7 +55,6 @@ Partial Module ModLANLETRA
 
     End Structure
 
-    Public printPicture As New Printing.PrintDocument
 
     Public Lizenz As String = ""    ' eingegebene Ziffernfolge von der Registrierung
     Public mellanoPubRSAKey As String = "<RSAKeyValue><Modulus>pTfjEzdXRP0H6q5X8fFilNyidRxGNcSzWD+nKx7pDgV5CedXhONTMwWoQsby0m7UEOfB1/kXxO82AZM80C7Q6NPGvqI9A73PSj6PBgWGywci4OILliKPm8rNJMa+s4TMAK7045nS4WChphqd08MjvNZoFNhS6HgVO1CIjqRWQF6xAF7iaLeydbHzfOC7W31MMlB5+Vui3AJv4Sg0MUeTXWd3AtsE26z1CvOSURY5bCBUD9wCoBXybA7iNXL9jmZA8QRkqmjpj+3nGHyhcJvtrj+v2xDjRda/dq7JhxW9LPoDBS5BLfQ4vXXn2UMZIt2sQC/qehx7wbQK5Xfr1blrsQ==</Modulus><Exponent>AQAB</Exponent></RSAKeyValue>"

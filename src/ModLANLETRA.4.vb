@@ -4,7 +4,6 @@ Partial Module ModLANLETRA
 
     Private Const VERTRES As Integer = 10
 
-    Public Const pi As Double = 3.1415926#
 
     ''' <summary>
     ''' Any failing read jumps to Fehler, is logged, and resumes at the next statement, so a failed

@@ -13,7 +13,7 @@ Partial Module ModLANLETRA
     ''' Being WithEvents, any Handles clause on printPicture follows whatever instance is assigned
     ''' here. Assigning Nothing detaches those handlers.
     ''' </summary>
-    Public WithEvents printPicture As System.Drawing.Printing.PrintDocument
+    Public WithEvents printPicture As New System.Drawing.Printing.PrintDocument
     ''' <summary>
     ''' Dim at module level is Private, so only code inside ModLANLETRA, in any of its partial files, can
     ''' reach this field.
@@ -80,10 +80,6 @@ Partial Module ModLANLETRA
 
     Public aesKey() As Byte
 
-    Public MyMailPort As Integer
-    Public MyIMAPHost As String
-    Public MyIMAPPort As Integer
-    Public MyMailPwd As String
 
 
     Public tmpPwdFile As String

@@ -165,21 +165,6 @@ Partial Module ModLANLETRA
         Dim reminderlevel As Integer
     End Structure
 
-    Public Structure TreeViewRecord
-        Dim PatName As String
-        Dim PatVorname As String
-        Dim PatKey As String
-        Dim MessDate As DateTime
-        Dim Eye As Short
-        Dim MetaGes As Double
-        Dim MetaD As Double
-        Dim MetaE As Double
-        Dim MetaA As Double
-        Dim Scotom As Double
-        Dim Spacing As Double
-        Dim FileName As String
-        Dim Remark As String
-    End Structure
 
     Public Enum NotePadUses
         ReminderTemplate = 1

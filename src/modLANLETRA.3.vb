@@ -4,7 +4,6 @@ Imports System.Security
 Imports System.Runtime.InteropServices
 
 Partial Module ModLANLETRA
-    Public Declare Function GetDeviceCaps Lib "gdi32" (ByVal hDC As IntPtr, ByVal nIndex As Int32) As Int32
 
     Public Sub PutTViewData(pgb As ToolStripProgressBar)
         On Error GoTo ErrExit

@@ -1,0 +1,2 @@
+Public Module BasicFunc
+End Module

@@ -1,0 +1,2 @@
+Public Class ModLANLETRA1
+End Class

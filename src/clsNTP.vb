@@ -1,0 +1,5 @@
+Public Class clsNTP
+End Class
+
+Public Class clsNTPThread
+End Class

@@ -1,0 +1,2 @@
+Public Module clsNetwork
+End Module

@@ -1,0 +1,2 @@
+Public Module clsUpdate
+End Module

@@ -1,0 +1,3 @@
+Public Class frmDialog
+    Inherits System.Windows.Forms.Form
+End Class

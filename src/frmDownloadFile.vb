@@ -1,0 +1,3 @@
+Public Class frmDownloadFile
+    Inherits System.Windows.Forms.Form
+End Class

@@ -1,0 +1,3 @@
+Public Class frmMailAddr
+    Inherits System.Windows.Forms.Form
+End Class

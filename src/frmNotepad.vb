@@ -1,0 +1,3 @@
+Public Class frmNotepad
+    Inherits System.Windows.Forms.Form
+End Class

@@ -1,0 +1,3 @@
+Public Class frmWebHelp
+    Inherits System.Windows.Forms.Form
+End Class

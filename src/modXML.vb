@@ -1,0 +1,2 @@
+Public Module modXML
+End Module
