@@ -9,7 +9,7 @@ Partial Public Class Form1
     Friend WithEvents TreeView1 As System.Windows.Forms.TreeView
     Friend WithEvents cmbPatient As System.Windows.Forms.ComboBox
 
-    Private Sub PrintDocument1_PrintPage(sender As Object, e As System.Drawing.Printing.PrintPageEventArgs)
+    Private Sub PrintDocument1_PrintPage(sender As Object, e As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDocument1.PrintPage
         On Error GoTo Err_
 
         WriteLog("Do Form1_PrintDocument1_PrintPage", 1100, 0, 0, True)
@@ -258,7 +258,7 @@ Err_:       WriteLog("Form1.PrintDocument1_PrintPage: " & Err.Description, logmo
 
     End Sub
 
-    Private Sub cmdPrint_Click(sender As Object, e As EventArgs)
+    Private Sub cmdPrint_Click(sender As Object, e As EventArgs) Handles cmdPrint.Click
 
         cmdSave_Click(sender, e)
 
@@ -325,7 +325,7 @@ Err_:       WriteLog("Form1.PrintDocument1_PrintPage: " & Err.Description, logmo
 
     End Sub
 
-    Private Sub PicB1_MouseClick(sender As System.Object, e As System.Windows.Forms.MouseEventArgs)
+    Private Sub PicB1_MouseClick(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles PicB1.MouseClick
         Dim mytext As String = ""
         mytext = "do MouseClick from: " & sender.ToString
         mytext = mytext & "MouseClick bRedrawActiv: " & bRedrawActiv
@@ -340,15 +340,15 @@ Err_:       WriteLog("Form1.PrintDocument1_PrintPage: " & Err.Description, logmo
         Call PicB1__MouseClick(Me, e)
     End Sub
 
-    Private Sub PicB1_MouseDown(sender As System.Object, e As System.Windows.Forms.MouseEventArgs)
+    Private Sub PicB1_MouseDown(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles PicB1.MouseDown
         Call PicB1__MouseDown(Me, sender, e)
     End Sub
 
-    Private Sub PicB1_MouseMove(sender As System.Object, e As System.Windows.Forms.MouseEventArgs)
+    Private Sub PicB1_MouseMove(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles PicB1.MouseMove
         Call PicB1__MouseMove(Me, sender, e)
     End Sub
 
-    Private Sub PicB1_MouseUp(sender As System.Object, e As System.Windows.Forms.MouseEventArgs)
+    Private Sub PicB1_MouseUp(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles PicB1.MouseUp
 
         If e.Button = Windows.Forms.MouseButtons.Right Then
 
@@ -360,7 +360,7 @@ Err_:       WriteLog("Form1.PrintDocument1_PrintPage: " & Err.Description, logmo
     End Sub
 
 
-    Private Sub PicB1_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs)
+    Private Sub PicB1_MouseWheel(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles PicB1.MouseWheel
         WriteLog("Form1_PicB1_MouseWheel bRedrawActiv:" & bRedrawActiv.ToString(), 999, 0, 0, True)
         If bRedrawActiv Then
             Exit Sub
@@ -377,7 +377,7 @@ Err_:       WriteLog("Form1.PicB1_MouseWheel", logmode, Err.Number, 0, True)
 
     End Sub
 
-    Private Sub PicB1_Paint(sender As System.Object, e As System.Windows.Forms.PaintEventArgs)
+    Private Sub PicB1_Paint(sender As System.Object, e As System.Windows.Forms.PaintEventArgs) Handles PicB1.Paint
         mygraphics = Nothing
         ' The screen Graphics only supplies the resolution for the new bitmap. After that,
         ' mygraphics is pointed at Picb1Bitmap.
@@ -399,40 +399,40 @@ Err_:       WriteLog("Form1.PicB1_MouseWheel", logmode, Err.Number, 0, True)
     End Sub
 
 
-    Private Sub CheckBox2_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub CheckBox2_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles CheckBox2.CheckedChanged
         InversColor()
     End Sub
 
-    Private Sub CheckBox2_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub CheckBox2_Click(sender As System.Object, e As System.EventArgs) Handles CheckBox2.Click
         HasChanged = True
 
     End Sub
 
-    Private Sub CheckBox2_KeyUp(sender As Object, e As KeyEventArgs)
+    Private Sub CheckBox2_KeyUp(sender As Object, e As KeyEventArgs) Handles CheckBox2.KeyUp
         Form1_KeyUp(sender, e)
     End Sub
 
-    Private Sub cmdNull_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub cmdNull_Click(sender As System.Object, e As System.EventArgs) Handles cmdNull.Click
         Call cmdNull__Click(Me)
     End Sub
 
-    Private Sub cmdNull_KeyUp(sender As Object, e As KeyEventArgs)
+    Private Sub cmdNull_KeyUp(sender As Object, e As KeyEventArgs) Handles cmdNull.KeyUp
         Form1_KeyUp(sender, e)
     End Sub
 
-    Private Sub LA_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub LA_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles LA.CheckedChanged
         Call LA__CheckedChanged(Me, sender, e)
     End Sub
 
-    Private Sub LA_KeyUp(sender As Object, e As KeyEventArgs)
+    Private Sub LA_KeyUp(sender As Object, e As KeyEventArgs) Handles LA.KeyUp
         Form1_KeyUp(sender, e)
     End Sub
 
-    Private Sub RA_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub RA_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles RA.CheckedChanged
         Call RA__CheckedChanged(Me, sender, e)
     End Sub
 
-    Private Sub RA_KeyUp(sender As Object, e As KeyEventArgs)
+    Private Sub RA_KeyUp(sender As Object, e As KeyEventArgs) Handles RA.KeyUp
         Form1_KeyUp(sender, e)
     End Sub
 
@@ -539,7 +539,7 @@ err_:       WriteLog("Form1.ChangePwd", 5, Err.Number, 0, True)
         ReDim AmslerBezierFeldHd(0 To AnzFelder - 1, 0 To AnzFelder - 1, 3)
         ReDim AmslerBezierFeldVd(0 To AnzFelder - 1, 0 To AnzFelder - 1, 3)
         CheckBox2.Checked = False
-        initAmslerBezier(Me, -1, -1, 0)  ' Zweck: Initialisiert alle Punktewerte
+        ModLANLETRA.initAmslerBezier(Me, -1, -1, 0)  ' Zweck: Initialisiert alle Punktewerte
         cmbPatientText.Text = St(74)
         RTB1.Text = St(25)
         Me.Text = MyStdTitle

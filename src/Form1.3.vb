@@ -68,11 +68,11 @@ ErrorHandler:
         Resume Next
     End Sub
 
-    Private Sub EMail1_Click(sender As Object, e As EventArgs)
+    Private Sub EMail1_Click(sender As Object, e As EventArgs) Handles EMail1.Click
         EMail1_GotFocus(sender, e)
     End Sub
 
-    Private Sub EMail1_GotFocus(sender As Object, e As EventArgs)
+    Private Sub EMail1_GotFocus(sender As Object, e As EventArgs) Handles EMail1.GotFocus
         ' The whole hint is selected, so the first key typed replaces it.
         If EMail1.Text = St(99) Then
             EMail1.SelectionStart = 0
@@ -80,7 +80,7 @@ ErrorHandler:
         End If
     End Sub
 
-    Private Sub EMail1_LostFocus(sender As Object, e As EventArgs)
+    Private Sub EMail1_LostFocus(sender As Object, e As EventArgs) Handles EMail1.LostFocus
         ' Empty text brings back the hint St(99).
         If EMail1.Text.Length = 0 Then EMail1.Text = St(99)
         If clsNetwork.IsEmail(EMail1.Text) And EMail1.Text <> St(99) Then
@@ -93,11 +93,11 @@ ErrorHandler:
         End If
     End Sub
 
-    Private Sub EMail1_TextChanged(sender As Object, e As EventArgs)
+    Private Sub EMail1_TextChanged(sender As Object, e As EventArgs) Handles EMail1.TextChanged
         If EMail1.Text <> St(99) Then EMail1.ForeColor = Color.Black Else EMail1.ForeColor = licol
     End Sub
 
-    Private Sub EMail1_Validated(sender As Object, e As EventArgs)
+    Private Sub EMail1_Validated(sender As Object, e As EventArgs) Handles EMail1.Validated
         ' Only a valid address is written to the ini file. An empty box or the hint is accepted
         ' without a warning; any other text shows a warning.
         If clsNetwork.IsEmail(EMail1.Text) Then
@@ -108,18 +108,18 @@ ErrorHandler:
         End If
     End Sub
 
-    Private Sub EMail2_Click(sender As Object, e As EventArgs)
+    Private Sub EMail2_Click(sender As Object, e As EventArgs) Handles EMail2.Click
         EMail2_GotFocus(sender, e)
     End Sub
 
-    Private Sub EMail2_GotFocus(sender As Object, e As EventArgs)
+    Private Sub EMail2_GotFocus(sender As Object, e As EventArgs) Handles EMail2.GotFocus
         If EMail2.Text = St(131) Then
             EMail2.SelectionStart = 0
             EMail2.SelectionLength = Len(EMail2.Text)
         End If
     End Sub
 
-    Private Sub EMail2_LostFocus(sender As Object, e As EventArgs)
+    Private Sub EMail2_LostFocus(sender As Object, e As EventArgs) Handles EMail2.LostFocus
         If EMail2.Text.Length = 0 Then EMail2.Text = St(131)
         If clsNetwork.IsEmail(EMail2.Text) And EMail2.Text <> St(131) Then
             EMail2.ForeColor = Color.Black
@@ -131,11 +131,11 @@ ErrorHandler:
         End If
     End Sub
 
-    Private Sub EMail2_TextChanged(sender As Object, e As EventArgs)
+    Private Sub EMail2_TextChanged(sender As Object, e As EventArgs) Handles EMail2.TextChanged
         If EMail2.Text <> St(131) Then EMail2.ForeColor = Color.Black Else EMail2.ForeColor = licol
     End Sub
 
-    Private Sub EMail2_Validated(sender As Object, e As EventArgs)
+    Private Sub EMail2_Validated(sender As Object, e As EventArgs) Handles EMail2.Validated
         ' Only a valid doctor address is written to the ini file. An empty box or the hint St(131)
         ' is accepted without a warning.
         If clsNetwork.IsEmail(EMail2.Text) Then
@@ -146,11 +146,11 @@ ErrorHandler:
         End If
     End Sub
 
-    Private Sub Text1_Click(sender As Object, e As EventArgs)
+    Private Sub Text1_Click(sender As Object, e As EventArgs) Handles cmbPatientText.Click
         Text1_GotFocus(sender, e)
     End Sub
 
-    Private Sub Text1_GotFocus(sender As Object, e As EventArgs)
+    Private Sub Text1_GotFocus(sender As Object, e As EventArgs) Handles cmbPatientText.GotFocus
         ' The hint is compared without regard to case.
         If LCase(cmbPatientText.Text) = LCase(St(74)) Then
             cmbPatientText.SelectionStart = 0
@@ -158,7 +158,7 @@ ErrorHandler:
         End If
     End Sub
 
-    Private Sub Text1_LostFocus(sender As Object, e As EventArgs)
+    Private Sub Text1_LostFocus(sender As Object, e As EventArgs) Handles cmbPatientText.LostFocus
         If cmbPatientText.Text.Length = 0 Then cmbPatientText.Text = St(74)
         ' The name is formatted and stored only when it is not the hint.
         If cmbPatientText.Text.Length > 0 And cmbPatientText.Text <> St(74) Then
@@ -167,7 +167,7 @@ ErrorHandler:
         End If
     End Sub
 
-    Private Sub Text1_TextChanged(sender As Object, e As EventArgs)
+    Private Sub Text1_TextChanged(sender As Object, e As EventArgs) Handles cmbPatientText.TextChanged
         ' The patient box falls back to the domain name while the hint is shown.
         cmbPatient.Text = Environment.UserDomainName.ToString()
         If cmbPatientText.Text <> St(74) Then
@@ -178,7 +178,7 @@ ErrorHandler:
         End If
     End Sub
 
-    Private Sub RTB1_GotFocus(sender As Object, e As EventArgs)
+    Private Sub RTB1_GotFocus(sender As Object, e As EventArgs) Handles RTB1.GotFocus
         Try
             RTB1.ForeColor = colText
             If RTB1.Text = St(25) Then
@@ -192,7 +192,7 @@ ErrorHandler:
         End Try
     End Sub
 
-    Private Sub RTB1_LostFocus(sender As Object, e As EventArgs)
+    Private Sub RTB1_LostFocus(sender As Object, e As EventArgs) Handles RTB1.LostFocus
         Try
             RTB1.ForeColor = colText
             If RTB1.Text = "" Then
@@ -207,17 +207,17 @@ ErrorHandler:
         End Try
     End Sub
 
-    Private Sub RTB1_TextChanged(sender As Object, e As EventArgs)
+    Private Sub RTB1_TextChanged(sender As Object, e As EventArgs) Handles RTB1.TextChanged
         ' The hint text and empty text do not count as a change.
         If RTB1.Text <> St(25) And RTB1.Text.Length > 0 Then HasChanged = True
         If RTB1.Text = St(25) Then RTB1.ForeColor = colHintText Else RTB1.ForeColor = colText
     End Sub
 
-    Private Sub Label1_Click(sender As Object, e As EventArgs)
+    Private Sub Label1_Click(sender As Object, e As EventArgs) Handles lblValues.Click
         ShowIndex = Not ShowIndex : CalculateAmsler(Me, AmslerBezierFeldH, AmslerBezierFeldV, scotoma, scotoma_Meta, TreeView1, False, False, 0)
     End Sub
 
-    Private Sub btnMenu_Click(sender As Object, e As EventArgs)
+    Private Sub btnMenu_Click(sender As Object, e As EventArgs) Handles btnMenu.Click
         Dim tmp As Point
         ' The menu is placed in screen coordinates, two button heights below the top of the
         ' button.
@@ -225,19 +225,19 @@ ErrorHandler:
         ContextMenuStrip1.Show(tmp)
     End Sub
 
-    Private Sub btnMenu_KeyUp(sender As Object, e As KeyEventArgs)
+    Private Sub btnMenu_KeyUp(sender As Object, e As KeyEventArgs) Handles btnMenu.KeyUp
         Form1_KeyUp(sender, e)
     End Sub
 
-    Private Sub SpeichernToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub SpeichernToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SpeichernToolStripMenuItem.Click
         SaveFile(Me, "", "", True, False, Environment.UserDomainName.ToString(), True, "", False)
     End Sub
 
-    Private Sub AnzeigenToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub AnzeigenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AnzeigenToolStripMenuItem.Click
         cmdOpen_Click(sender, e)
     End Sub
 
-    Private Sub VersendenToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub VersendenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles VersendenToolStripMenuItem.Click
         Dim tmp As String
         tmp = Text
 
@@ -256,11 +256,11 @@ ErrorHandler:
         End If
     End Sub
 
-    Private Sub ChgPasswordToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ChgPasswordToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ChgPasswordToolStripMenuItem.Click
         ChangePwd()
     End Sub
 
-    Private Sub AutoLoginToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub AutoLoginToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AutoLoginToolStripMenuItem.Click
         AutoLoginToolStripMenuItem.Checked = Not AutoLoginToolStripMenuItem.Checked
         If AutoLoginToolStripMenuItem.Checked Then
             WriteToIniFile(iniFile, "System", "AutoLogin", "True", 3L, False, "", 0)
@@ -274,7 +274,7 @@ ErrorHandler:
         bAutoLogin = ReadFromIniFile(iniFile, "System", "AutoLogin", "false", IniRetVal.Logisch, "", 0)
     End Sub
 
-    Private Sub Timer5min_Tick(sender As Object, e As EventArgs)
+    Private Sub Timer5min_Tick(sender As Object, e As EventArgs) Handles Timer5min.Tick
         Dim tmp As Exception
 
         ' The timer is off while this runs and is turned back on only if the form is enabled.
@@ -304,7 +304,7 @@ ErrorHandler:
         UpdateHandling(Me) : Timer5min.Enabled = Me.Enabled
     End Sub
 
-    Private Sub FlickerToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub FlickerToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles FlickerToolStripMenuItem.Click
         Flickern()
     End Sub
 
@@ -338,7 +338,7 @@ ErrorHandler:
         End If
     End Sub
 
-    Private Sub TimerFlicker_Tick(sender As Object, e As EventArgs)
+    Private Sub TimerFlicker_Tick(sender As Object, e As EventArgs) Handles TimerFlicker.Tick
         If Not flickerAuto Then TimerFlicker.Enabled = False : Exit Sub
 
         ' The timer is stopped while a file loads, so a slow load cannot overlap the next tick.

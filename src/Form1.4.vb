@@ -168,7 +168,7 @@ Err:
         Dim Y As Integer
     End Structure
 
-    Private Sub AboutusToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub AboutusToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AboutusToolStripMenuItem.Click
 
         Dim useInternet As String = ""
 
@@ -178,14 +178,14 @@ Err:
 
     End Sub
 
-    Private Sub PBLogoMellano_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub PBLogoMellano_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PBLogoMellano.Click
         clsNetwork.ShowWebPage("http://www.mellano.example/")
     End Sub
 
     ''' <summary>
     ''' Drucker auswählen
     ''' </summary>
-    Private Sub DruckerwaehlenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub DruckerwaehlenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DruckerwaehlenToolStripMenuItem.Click
 
         Dim objfrmPrinterSel As New frmPrinterSel
 
@@ -200,14 +200,14 @@ Err:
     ''' <summary>
     ''' Drucken
     ''' </summary>
-    Private Sub DruckenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub DruckenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DruckenToolStripMenuItem.Click
         cmdPrint_Click(sender, e)
     End Sub
 
     ''' <summary>
     ''' Automatisches Backup ein/ausschalten
     ''' </summary>
-    Private Sub CalibrationToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CalibrationToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CalibrationToolStripMenuItem.Click
 
         If CalibrationToolStripMenuItem.Checked = True Then
             CalibrationToolStripMenuItem.Checked = False
@@ -221,7 +221,7 @@ Err:
     End Sub
 
 
-    Private Sub ToolStripMenuItem5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ToolStripMenuItem5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem5.Click
         Try
             Dim objfrmDiary As New frmDiary
 
@@ -231,11 +231,11 @@ Err:
         End Try
     End Sub
 
-    Private Sub lblValues_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub lblValues_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblValues.GotFocus
         btnMenu.Focus()
     End Sub
 
-    Private Sub Label1_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Label1_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblValues.Resize
         lblInfo1.Top = lblValues.Top + 20
         lblInfo1.Left = lblValues.Left + lblValues.Width + 10
     End Sub
@@ -243,11 +243,11 @@ Err:
     ''' <summary>
     ''' Fehlerticket senden
     ''' </summary>
-    Private Sub FehlerticketToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub FehlerticketToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FehlerticketToolStripMenuItem.Click
         Dim InstalledVer = clsUpdate.GetAssemblyVersion()
         Dim errText As String = ""
         Dim MailAttach() As String
-        Dim ret As Integer = 0
+        Dim ret As String = ""
         Dim submit As String
         Dim objfrmNotepad As frmNotepad
 
@@ -279,9 +279,9 @@ Err:
                                    errText, MailAttach, MyMailHost, MyMailPort, MyMailUser, MyMailPwd,
                                    MyMailSSL, 30000)
 
-                If ret <> 0 Then
+                If ret <> "" Then
                     MsgBox_(mellanoFont, St(39) + ControlChars.NewLine +
-                        ErrorToString(ret), MsgBoxO, MessageBoxButtons.YesNo, St(39))
+                        ret, MsgBoxO, MessageBoxButtons.YesNo, St(39))
                 End If
             End If
         Else
@@ -297,28 +297,28 @@ Err:
     ''' <summary>
     ''' Onlineticketsystem aufrufen
     ''' </summary>
-    Private Sub TicketSystemToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TicketSystemToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TicketSystemToolStripMenuItem.Click
         System.Diagnostics.Process.Start(TicketsystemURL)
     End Sub
 
     ''' <summary>
     ''' Send Nachricht
     ''' </summary>
-    Private Sub btnSendMess_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnSendMess_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSendMess.Click
         VersendenToolStripMenuItem_Click(sender, e)
     End Sub
 
-    Private Sub btnSendMess_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub btnSendMess_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles btnSendMess.KeyUp
         Form1_KeyUp(sender, e)
     End Sub
 
-    Private Sub HlpwizardToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub HlpwizardToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HlpwizardToolStripMenuItem.Click
         Wizard.wizardURL = wizardStdURL
         Wizard.Show()
     End Sub
 
 
-    Private Sub DownloadManualToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub DownloadManualToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DownloadManualToolStripMenuItem.Click
         Dim filename As String
         If clsNetwork.AvailInternetSync(True) = True Then
             Dim osWeb As New System.Net.WebClient()
@@ -341,7 +341,7 @@ Err:
     ''' <summary>
     ''' Neue Untersuchung
     ''' </summary>
-    Private Sub NewExamToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub NewExamToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NewExamToolStripMenuItem.Click
         initPatient()
     End Sub
 

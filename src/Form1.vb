@@ -11,6 +11,7 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Dim MsgBoxO As Form
+    Public Patienten() As String = {}
     Friend WithEvents PicB1 As System.Windows.Forms.PictureBox
     Friend WithEvents lblValues As System.Windows.Forms.Label
     Friend WithEvents cmdSave As System.Windows.Forms.Button
@@ -109,7 +110,7 @@ Partial Public Class Form1
             WriteLog("Form1.initAmslerBezier: " & ex.Message, logmode, , , True)
         End Try
     End Sub
-    Private Sub Form1_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
+    Private Sub Form1_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         ' Each ini write is attempted even if an earlier one fails.
         On Error Resume Next
         If IsEmail(MyMailAddress) Then WriteToIniFile(iniFile, "System", "MyMail", MyMailAddress)
@@ -119,7 +120,7 @@ Partial Public Class Form1
         WriteLog("Programmende", , , , True)
         wa.Close()
     End Sub
-    Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+    Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         On Error GoTo Err_handler
         ' AutoSave writes the file before any prompt, so the prompts below can still cancel the
         ' close, but the save has already happened.
@@ -177,7 +178,7 @@ Err_handler:
         ' Errors are logged and skipped so that a failing step does not block closing.
         Resume Next
     End Sub
-    Private Sub Form1_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub Form1_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         Select Case e.KeyCode
             Case Keys.PageDown  ' naechstes Bild auswählen
                 nextFlickerFile(1)
@@ -205,14 +206,33 @@ Err_handler:
     End Sub
     Public Sub ShowFlickerFile()
     End Sub
-    Public Sub Form1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    ''' <summary>
+    ''' The main window's own start, after login and ReadIniValues: grid, today's result (or a
+    ''' fresh grid) with the last earlier result as oldInd for the close, texts, own data from the
+    ''' ini and the menu ticks.
+    ''' </summary>
+    Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        MsgBoxO = Me : ChgIsFree = True
+        ScreenSize(Me)
+        initPatient()
+        Timer5min_Tick(sender, e)
+        oldInd = getlastLANLETRA(Me)
+        If Not loadFile(Me, UserDateiname, 0, "", "", False) Then initPatient()
+        Form1_SetLanguage()
+        DrMailAddress = cvtNothingStr(ReadFromIniFile(iniFile, "System", "DrMail", "", IniRetVal.eMailString))
+        EMail1.Text = MyMailAddress : EMail1_LostFocus(sender, e)
+        EMail2.Text = DrMailAddress : EMail2_LostFocus(sender, e)
+        Text1_LostFocus(sender, e)
+        AutoLoginToolStripMenuItem.Checked = bAutoLogin : CalibrationToolStripMenuItem.Checked = AutoBackup
+    End Sub
+    Public Sub Form1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         Form1__MouseMove(Me, sender, e)
     End Sub
-    Private Sub Form1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub Form1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
         ' The mouse-up is forwarded to the picture box only while lWinOs is below 10000000.
         If lWinOs < 10000000 Then PicB1_MouseUp(sender, e)
     End Sub
-    Private Sub Form1_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub Form1_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseWheel
         If bRedrawActiv = False Then
             WriteLog("Do Form1.MouseWheel, WinOS:" & lWinOs, 500, , , True)
             If lWinOs < 640000 Then
@@ -227,7 +247,7 @@ Err_handler:
             End If
         End If
     End Sub
-    Private Sub Form1_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Form1_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         ' Setting sizes below can raise Resize again. The flag stops that nested call from running
         ' the layout twice.
         If ResizeActive Then Exit Sub
@@ -421,14 +441,14 @@ Err_handler:
         WriteLog("Form1.InversColor", logmode, Err.Number, , True)
         Resume Next
     End Sub
-    Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
         ' Saving is blocked while notChangeable is set.
         If notChangeable = False Then SaveFile(Me, , , , , Environment.UserDomainName.ToString, True)
     End Sub
-    Private Sub cmdSave_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub cmdSave_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles cmdSave.KeyUp
         Form1_KeyUp(sender, e)
     End Sub
-    Private Sub cmdOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOpen.Click
         Dim Answer As Long
         Dim aesKeyNew() As Byte
         Dim i As Integer = 0
@@ -473,10 +493,10 @@ ErrHandler:
         ModLANLETRA.initAmslerBezier(Me, -1, -1, 0)
         Refresh()
     End Sub
-    Private Sub cmdOpen_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub cmdOpen_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles cmdOpen.KeyUp
         Form1_KeyUp(sender, e)
     End Sub
-    Private Sub CheckBox1_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub CheckBox1_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckBox1.CheckedChanged
         cbHori_CheckedChanged(sender, e)
         ' Full mode forces both line directions on and locks them. Unchecking only unlocks them
         ' and keeps their state.
@@ -494,10 +514,10 @@ ErrHandler:
         End If
         Refresh()
     End Sub
-    Private Sub CheckBox1_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub CheckBox1_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles CheckBox1.KeyUp
         Form1_KeyUp(sender, e)
     End Sub
-    Private Sub cbHori_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cbHori_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbHori.CheckedChanged
         ShowStatus()
         If cbHori.Checked And cbVert.Checked And CheckBox1.Checked = False Then
             ToolTip1.SetToolTip(PicB1, "")
@@ -505,26 +525,26 @@ ErrHandler:
             ToolTip1.SetToolTip(PicB1, "")
         End If
     End Sub
-    Private Sub cbHori_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cbHori_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbHori.CheckStateChanged
         vFett = False : hFett = False
         Refresh()
     End Sub
-    Private Sub cbHori_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub cbHori_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles cbHori.KeyUp
         Form1_KeyUp(sender, e)
     End Sub
-    Private Sub cbVert_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cbVert_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbVert.CheckStateChanged
         vFett = False : hFett = False
         Refresh()
     End Sub
-    Private Sub cbVert_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cbVert_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbVert.Click
         ' Click is raised only by user clicks, not when CheckBox1 sets Checked in code, so only
         ' user toggles mark the test as changed.
         HasChanged = True
     End Sub
-    Private Sub cbHori_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cbHori_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbHori.Click
         HasChanged = True
     End Sub
-    Private Sub cbVert_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub cbVert_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles cbVert.KeyUp
         Form1_KeyUp(sender, e)
     End Sub
 End Class

@@ -7,7 +7,7 @@ Partial Module ModLANLETRA
     ''' the binary curve and scotoma data plus a text trailer. Returns False when blocked, cancelled
     ''' at the patient prompt, on error or when no file was written.
     ''' </summary>
-    Public Function SaveFile(ByRef frm As Form1, ByVal cmbPatText As String, Optional ByVal FiNaNoDialog As String = "", Optional ByVal KillExistFile As Boolean = True, Optional ByVal bUpdateTreeView As Boolean = False, Optional ByVal PatientenName As String = "", Optional ByVal ArrayCopy As Boolean = True, Optional ByVal FileDate As String = "", Optional ByVal otherkeyword As Boolean = False) As Boolean
+    Public Function SaveFile(ByRef frm As Form1, Optional ByVal cmbPatText As String = "", Optional ByVal FiNaNoDialog As String = "", Optional ByVal KillExistFile As Boolean = True, Optional ByVal bUpdateTreeView As Boolean = False, Optional ByVal PatientenName As String = "", Optional ByVal ArrayCopy As Boolean = True, Optional ByVal FileDate As String = "", Optional ByVal otherkeyword As Boolean = False) As Boolean
         ' Returns False without changing anything while another save, a load or scotoma drawing is
         ' running.
         If (saveActive) Or (loadActive) Or (bDrawScotom) Then Return False
