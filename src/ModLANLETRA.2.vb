@@ -757,7 +757,7 @@ ERR1:
     ''' Shows frmDialog modally with two checkboxes, owned by frm. Only OK and OKCancel set button
     ''' visibility. Any other value leaves the dialog's own defaults.
     ''' </summary>
-    Public Function MsgBoxMod(ByVal frm As Form, ByRef retcb1 As Boolean, ByVal retcb2 As Boolean, ByVal Message As String, Optional ByVal Title As String = "", Optional ByVal buttons As MessageBoxButtons = MessageBoxButtons.OK, Optional ByVal cb1Text As String = "", Optional ByVal cb2Text As String = "") As DialogResult
+    Public Function MsgBoxMod(ByVal frm As Form, ByRef retcb1 As Boolean, ByRef retcb2 As Boolean, ByVal Message As String, Optional ByVal Title As String = "", Optional ByVal buttons As MessageBoxButtons = MessageBoxButtons.OK, Optional ByVal cb1Text As String = "", Optional ByVal cb2Text As String = "") As DialogResult
 
         Dim f4 As New frmDialog
         Dim r As DialogResult = DialogResult.None

@@ -17,7 +17,7 @@ Public Module clsNetwork
 
     Public Function IsEmail(ByVal s As String) As Boolean
         If s Is Nothing Then Return False
-        Return Text.RegularExpressions.Regex.IsMatch(s.Trim(), "^[^@\s]+@[^@\s]+\.[^@\s\.]+$")
+        Return System.Text.RegularExpressions.Regex.IsMatch(s.Trim(), "^[^@\s]+@[^@\s]+\.[^@\s\.]+$")
     End Function
 
     ''' <summary>
@@ -59,7 +59,7 @@ Public Module clsNetwork
                                 ByVal timeoutMs As Integer, ByVal saveAs As String) As String
         Try
             Dim data As Byte() = HttpGet(url, timeoutMs)
-            content = Text.Encoding.UTF8.GetString(data)
+            content = System.Text.Encoding.UTF8.GetString(data)
             If saveAs = "" And Not asText Then saveAs = Path.GetTempFileName()
             If saveAs <> "" Then File.WriteAllBytes(saveAs, data)
             Return If(asText, content, saveAs)
@@ -87,7 +87,7 @@ Public Module clsNetwork
         End If
         Try
             Using wc As New WebClient()
-                Return Text.Encoding.UTF8.GetString(wc.UploadFile(url, method, file))
+                Return System.Text.Encoding.UTF8.GetString(wc.UploadFile(url, method, file))
             End Using
         Catch ex As Exception
             WriteLog("clsNetwork.PostHttpFile " & url & ": " & ex.Message, logmode, 0, 0, True)
@@ -191,7 +191,7 @@ Public Module clsNetwork
                 HeldLocks.Remove(key)
             End If
         End SyncLock
-        If Not IO.File.Exists(file) Then Return True
+        If Not System.IO.File.Exists(file) Then Return True
         Try
             Using New FileStream(file, FileMode.Open, FileAccess.Read, FileShare.None)
             End Using

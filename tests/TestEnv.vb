@@ -1,0 +1,57 @@
+Imports System.Runtime.CompilerServices
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Set-up shared by the tests: a fresh documents folder with the program's own start (initProgram),
+''' the main window as the program shows it, and answers for the modal dialogs a job opens.
+''' </summary>
+Public Module TestEnv
+    Private ReadOnly pending As New Queue(Of Action(Of Form))
+    Private WithEvents answerTimer As New Timer With {.Interval = 100}
+
+    ''' <summary>A new user: empty documents folder, no password yet, then initProgram.</summary>
+    Public Sub StartFresh()
+        EigeneDateienPfad = Path.Combine(Path.GetTempPath(), "lanletra-" & Guid.NewGuid.ToString("N")) & "/"
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("SOFTWARE\mellano", False)
+        initProgram()
+        aesKey = Text.Encoding.UTF8.GetBytes("test key of the day")
+    End Sub
+
+    ''' <summary>The default main window, shown, with the licence gate opened for the test.</summary>
+    Public Function MainForm() As Form1
+        AvailFunct(0) = True
+        ReadIniValues()
+        Dim f As Form1 = WindowsApplication1.My.MyProject.Forms.Form1
+        f.Show()
+        Application.DoEvents()
+        Return f
+    End Function
+
+    Public Sub CloseMainForm()
+        DontAskForPrgEnd = True : AutoBackup = False
+        WindowsApplication1.My.MyProject.Forms.Form1.Close()
+        WindowsApplication1.My.MyProject.Forms.Form1 = Nothing
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Each action answers the next modal dialog that opens, in order.</summary>
+    Public Sub Answer(ParamArray actions() As Action(Of Form))
+        For Each a In actions : pending.Enqueue(a) : Next
+        answerTimer.Start()
+    End Sub
+
+    ''' <summary>An answer that closes a dialog with the given result.</summary>
+    Public Function Reply(result As DialogResult) As Action(Of Form)
+        Return Sub(f) f.DialogResult = result
+    End Function
+
+    Private Sub answerTimer_Tick(sender As Object, e As EventArgs) Handles answerTimer.Tick
+        Dim modal = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Modal AndAlso f.Visible)
+        If modal Is Nothing OrElse pending.Count = 0 Then
+            If pending.Count = 0 Then answerTimer.Stop()
+            Return
+        End If
+        pending.Dequeue()(modal)
+    End Sub
+End Module
