@@ -4,12 +4,6 @@ Imports System.Drawing.Printing
 Partial Module ModLANLETRA
 
     ''' <summary>
-    ''' Called through Declare, so the gdi32 export is found by name on first call. hDC must come
-    ''' from Graphics.GetHdc, and that Graphics cannot draw again until Graphics.ReleaseHdc returns
-    ''' the handle.
-    ''' </summary>
-    Public Declare Function GetDeviceCaps Lib "gdi32" (ByVal hDC As IntPtr, ByVal nIndex As Integer) As Integer
-    ''' <summary>
     ''' Being WithEvents, any Handles clause on printPicture follows whatever instance is assigned
     ''' here. Assigning Nothing detaches those handlers.
     ''' </summary>

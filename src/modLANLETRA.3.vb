@@ -453,6 +453,7 @@ ErrExit:
                 ' Convert millimeters to inches (1 inch is 25.4 mm)
                 Dim monitorWidthInch As Single = Convert.ToSingle(GetDeviceCaps(screen_hDC, 4)) / conversion
                 Dim monitorHeightInch As Single = Convert.ToSingle(GetDeviceCaps(screen_hDC, 6)) / conversion
+                graphics.ReleaseHdc(screen_hDC)
 
                 ' For example, 1920 px across 527 mm gives 527 / 25.4 = 20.75 in, or about 92.5
                 ' pixels per inch.

@@ -1,5 +1,5 @@
 ' Stand-in for the user32/kernel32 calls GetAsyncKeyState, GetTickCount and SetCursorPos,
-' which the program uses without a Declare. Windows DLLs are not available here, so these
+' which the program uses without a Declare, and for the gdi32 call GetDeviceCaps. Windows DLLs are not available here, so these
 ' are written with .NET's own means under the names the code calls.
 Module Win32StandIn
 
@@ -26,5 +26,22 @@ Module Win32StandIn
     Public Function SetCursorPos(ByVal x As Integer, ByVal y As Integer) As Integer
         Cursor.Position = New Point(x, y)
         Return 1
+    End Function
+
+    ''' <summary>
+    ''' gdi32 GetDeviceCaps for the screen: HORZRES (8) and VERTRES (10) in pixels, HORZSIZE (4) and
+    ''' VERTSIZE (6) in millimetres from the display's dots per inch.
+    ''' </summary>
+    Public Function GetDeviceCaps(ByVal hDC As IntPtr, ByVal nIndex As Integer) As Integer
+        Dim r As Rectangle = Screen.PrimaryScreen.Bounds
+        Using g As Graphics = Graphics.FromHwnd(IntPtr.Zero)
+            Select Case nIndex
+                Case 8 : Return r.Width
+                Case 10 : Return r.Height
+                Case 4 : Return CInt(r.Width * 25.4 / g.DpiX)
+                Case 6 : Return CInt(r.Height * 25.4 / g.DpiY)
+            End Select
+        End Using
+        Return 0
     End Function
 End Module

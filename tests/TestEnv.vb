@@ -46,6 +46,14 @@ Public Module TestEnv
         Return Sub(f) f.DialogResult = result
     End Function
 
+    '''<summary>An answer that types a password into frmLogin and presses OK.</summary>
+    Public Function Typed(pwd As String) As Action(Of Form)
+        Return Sub(f)
+                   CType(f, frmLogin).PasswordTextBox.Text = pwd
+                   CType(f, frmLogin).OK.PerformClick()
+               End Sub
+    End Function
+
     Private Sub answerTimer_Tick(sender As Object, e As EventArgs) Handles answerTimer.Tick
         Dim modal = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Modal AndAlso f.Visible)
         If modal Is Nothing OrElse pending.Count = 0 Then

@@ -15,7 +15,7 @@ Imports System.Reflection
 <Assembly: System.Reflection.AssemblyCompanyAttribute("WindowsApplication1"),  _
  Assembly: System.Reflection.AssemblyConfigurationAttribute("Debug"),  _
  Assembly: System.Reflection.AssemblyFileVersionAttribute("1.0.0.0"),  _
- Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+248981805b0ddd80bc40678ca65844d626e9694b"),  _
+ Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+6efb70455964a79c43fb419618c733d934fc6ead"),  _
  Assembly: System.Reflection.AssemblyProductAttribute("WindowsApplication1"),  _
  Assembly: System.Reflection.AssemblyTitleAttribute("WindowsApplication1"),  _
  Assembly: System.Reflection.AssemblyVersionAttribute("1.0.0.0"),  _

@@ -1,0 +1,16 @@
+Public Class StartTests
+    <Fact>
+    Public Sub FirstRunSetsPasswordThenLoginAcceptsOnlyIt()
+        StartFresh()
+        Answer(Typed("secret1"))
+        Assert.True(loginUser())
+        Dim key() As Byte = aesKey
+        Assert.True(FileEx(MyAESTresor))
+        Answer(Typed("wrong"),
+               Typed("secret1"))
+        Assert.True(loginUser())
+        Assert.Equal(key, aesKey)
+        Answer(Sub(f) CType(f, frmLogin).Cancel.PerformClick())
+        Assert.False(loginUser())
+    End Sub
+End Class
