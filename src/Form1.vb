@@ -213,6 +213,7 @@ Err_handler:
     ''' </summary>
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         MsgBoxO = Me : ChgIsFree = True
+        calcMainFormSize(Me, True)
         ScreenSize(Me)
         initPatient()
         Timer5min_Tick(sender, e)

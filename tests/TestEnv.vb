@@ -29,7 +29,7 @@ Public Module TestEnv
     End Function
 
     Public Sub CloseMainForm()
-        DontAskForPrgEnd = True : AutoBackup = False
+        forcePrgEnd = True
         WindowsApplication1.My.MyProject.Forms.Form1.Close()
         WindowsApplication1.My.MyProject.Forms.Form1 = Nothing
         Application.DoEvents()
@@ -53,6 +53,13 @@ Public Module TestEnv
                    CType(f, frmLogin).OK.PerformClick()
                End Sub
     End Function
+
+    '''<summary>Raises a control's event the way WinForms does, through its protected On... method.</summary>
+    Public Sub Raise(ctrl As Object, onMethod As String, args As EventArgs)
+        ctrl.GetType().GetMethod(onMethod, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance,
+                                 Nothing, {args.GetType()}, Nothing).Invoke(ctrl, {args})
+        Application.DoEvents()
+    End Sub
 
     Private Sub answerTimer_Tick(sender As Object, e As EventArgs) Handles answerTimer.Tick
         Dim modal = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Modal AndAlso f.Visible)

@@ -15,7 +15,7 @@ Imports System.Reflection
 <Assembly: System.Reflection.AssemblyCompanyAttribute("WindowsApplication1"),  _
  Assembly: System.Reflection.AssemblyConfigurationAttribute("Debug"),  _
  Assembly: System.Reflection.AssemblyFileVersionAttribute("1.0.0.0"),  _
- Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+6efb70455964a79c43fb419618c733d934fc6ead"),  _
+ Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+4d6ef434969cb38d6a29efed3fc6d89bd5cd10ec"),  _
  Assembly: System.Reflection.AssemblyProductAttribute("WindowsApplication1"),  _
  Assembly: System.Reflection.AssemblyTitleAttribute("WindowsApplication1"),  _
  Assembly: System.Reflection.AssemblyVersionAttribute("1.0.0.0"),  _

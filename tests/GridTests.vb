@@ -1,0 +1,50 @@
+Public Class GridTests
+    <Fact>
+    Public Sub StartGivesReadyGridForBothEyes()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        Assert.True(ChgIsFree)
+        Assert.Equal(AnzFelder - 1, UBound(AmslerBezierFeldHrA, 1))
+        Assert.Equal(AnzFelder - 1, UBound(AmslerBezierFeldVlA, 2))
+        Assert.Equal(St(21), f.RA.Text)
+        Assert.Equal(St(99), f.EMail1.Text)
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub EyeSwitchKeepsEachEyesGrid()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        AmslerBezierFeldH(1, 1, 1) = New Point(7, 9)
+        f.LA.Checked = True
+        Assert.Equal(New Point(7, 9), AmslerBezierFeldHrA(1, 1, 1))
+        Assert.NotEqual(New Point(7, 9), AmslerBezierFeldH(1, 1, 1))
+        f.RA.Checked = True
+        Assert.Equal(New Point(7, 9), AmslerBezierFeldH(1, 1, 1))
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub InvertIsKeptPerEye()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.CheckBox2.Checked = True
+        Assert.True(CurrentInversStateRA)
+        Assert.Equal(Color.White, bkcol)
+        f.LA.Checked = True
+        Assert.False(f.CheckBox2.Checked)
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub IndexToggleShortensTheValues()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        Dim full As String = f.lblValues.Text
+        Raise(f.lblValues, "OnClick", EventArgs.Empty)
+        Assert.NotEqual(full, f.lblValues.Text)
+        Raise(f.lblValues, "OnClick", EventArgs.Empty)
+        Assert.Equal(full, f.lblValues.Text)
+        CloseMainForm()
+    End Sub
+End Class
