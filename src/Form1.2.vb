@@ -453,7 +453,7 @@ Err_:       WriteLog("Form1.PicB1_MouseWheel", logmode, Err.Number, 0, True)
             ' Re-encryption runs only when the temp password file exists and the new password
             ' differs from the old one; otherwise the key store is left as it is.
             If FileEx(tmpPwdFile) And Not typedinPwd = typedinPwd2 Then
-                strAesKey = typedinPwd
+                strAesKey = typedinPwd2
                 Dim buffer As String
                 Dim aesKeyArray() As Byte
                 ' The key store is decrypted with the old password and re-encrypted with the

@@ -76,7 +76,7 @@ Partial Module ModLANLETRA
                             HasChanged = True
                         End If
 
-                        If SaveFile(frm, frm.cmbPatient.Text, babyfile) = False Then Exit Try
+                        If SaveFile(frm, frm.cmbPatient.Text, babyfile, otherkeyword:=True) = False Then Exit Try
 
                         aesKey = orgKey ' reset org - same as: aesKey = origKey
 

@@ -12,6 +12,20 @@ Public Class GridTests
     End Sub
 
     <Fact>
+    Public Sub ClickOnHorizontalLineBendsItAndEnablesSave()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.cbHori.Checked = True
+        Dim before As Point(,,) = CType(AmslerBezierFeldH.Clone(), Point(,,))
+        Dim p As Point = AmslerBezierFeldH(3, 2, 1)
+        Raise(f.PicB1, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y + 4, 0))
+        Assert.NotEqual(before.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
+        Assert.True(HasChanged)
+        Assert.True(f.cmdSave.Enabled)
+        CloseMainForm()
+    End Sub
+
+    <Fact>
     Public Sub EyeSwitchKeepsEachEyesGrid()
         StartFresh()
         Dim f As Form1 = MainForm()

@@ -15,7 +15,7 @@ Imports System.Reflection
 <Assembly: System.Reflection.AssemblyCompanyAttribute("WindowsApplication1"),  _
  Assembly: System.Reflection.AssemblyConfigurationAttribute("Debug"),  _
  Assembly: System.Reflection.AssemblyFileVersionAttribute("1.0.0.0"),  _
- Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+4d6ef434969cb38d6a29efed3fc6d89bd5cd10ec"),  _
+ Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+34bae647b94e22893d11d304c2aa00081298a33d"),  _
  Assembly: System.Reflection.AssemblyProductAttribute("WindowsApplication1"),  _
  Assembly: System.Reflection.AssemblyTitleAttribute("WindowsApplication1"),  _
  Assembly: System.Reflection.AssemblyVersionAttribute("1.0.0.0"),  _
