@@ -61,4 +61,38 @@ Public Class GridTests
         Assert.Equal(full, f.lblValues.Text)
         CloseMainForm()
     End Sub
+    <Fact>
+    Public Sub ResetAndNewExamGiveStraightLinesAgain()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.cbHori.Checked = True
+        Dim before As Point(,,) = CType(AmslerBezierFeldH.Clone(), Point(,,))
+        Dim p As Point = AmslerBezierFeldH(3, 2, 1)
+        Raise(f.PicB1, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y + 4, 0))
+        f.cmdNull.PerformClick()
+        Assert.Equal(before.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
+        Raise(f.PicB1, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y + 4, 0))
+        f.NewExamToolStripMenuItem.PerformClick()
+        Assert.Equal(before.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
+        Assert.Equal(St(25), f.RTB1.Text)
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub OwnEmailIsCheckedAndStored()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        Dim shown As String = ""
+        f.EMail1.Text = "no address"
+        Answer(Sub(d)
+                   shown = d.Controls.OfType(Of Label).Select(Function(l) l.Text).FirstOrDefault()
+                   d.DialogResult = DialogResult.OK
+               End Sub)
+        Raise(f.EMail1, "OnValidated", EventArgs.Empty)
+        Assert.Equal(St(175), shown)
+        f.EMail1.Text = "me@example.org"
+        Raise(f.EMail1, "OnValidated", EventArgs.Empty)
+        Assert.Equal("me@example.org", ReadFromIniFile(iniFile, "System", "MyMail", "", IniRetVal.Text))
+        CloseMainForm()
+    End Sub
 End Class

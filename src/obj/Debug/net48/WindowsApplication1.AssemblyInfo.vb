@@ -15,7 +15,7 @@ Imports System.Reflection
 <Assembly: System.Reflection.AssemblyCompanyAttribute("WindowsApplication1"),  _
  Assembly: System.Reflection.AssemblyConfigurationAttribute("Debug"),  _
  Assembly: System.Reflection.AssemblyFileVersionAttribute("1.0.0.0"),  _
- Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+34bae647b94e22893d11d304c2aa00081298a33d"),  _
+ Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+e4f78aa0f823c56dc0e054a99b46cda96e1faac0"),  _
  Assembly: System.Reflection.AssemblyProductAttribute("WindowsApplication1"),  _
  Assembly: System.Reflection.AssemblyTitleAttribute("WindowsApplication1"),  _
  Assembly: System.Reflection.AssemblyVersionAttribute("1.0.0.0"),  _
