@@ -10,10 +10,12 @@ Public Module TestEnv
     Private ReadOnly pending As New Queue(Of Action(Of Form))
     Private WithEvents answerTimer As New Timer With {.Interval = 100}
 
-    ''' <summary>A new user: empty documents folder, no password yet, then initProgram.</summary>
-    Public Sub StartFresh()
+    ''' <summary>A new user: empty documents folder, no password yet, then initProgram
+    ''' (with the ini's ServerURL pointing at the server stand-in when asked).</summary>
+    Public Sub StartFresh(Optional withServer As Boolean = False)
         EigeneDateienPfad = Path.Combine(Path.GetTempPath(), "lanletra-" & Guid.NewGuid.ToString("N")) & "/"
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("SOFTWARE\mellano", False)
+        If withServer Then WriteToIniFile(EigeneDateienPfad & "LANLETRA-Dateien/LANLETRA-User.ini", "System", "ServerURL", ServerUrl())
         initProgram()
         aesKey = Text.Encoding.UTF8.GetBytes("test key of the day")
     End Sub
@@ -26,6 +28,34 @@ Public Module TestEnv
         f.Show()
         Application.DoEvents()
         Return f
+    End Function
+
+    Private server As String = ""
+    Public ServerData As String
+
+    '''<summary>The web server stand-in (stubs/server), started once in this process on a free port,
+    ''' serving a copy of its data folder (ServerData).</summary>
+    Public Function ServerUrl() As String
+        If server <> "" Then Return server
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port As Integer = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+        Dim bin As String = AppDomain.CurrentDomain.BaseDirectory
+        ServerData = Path.Combine(Path.GetTempPath(), "lanletra-www-" & port)
+        FileIO.FileSystem.CopyDirectory(Path.Combine(bin, "..", "..", "..", "..", "stubs", "server", "www"), ServerData, True)
+        Dim t As New Threading.Thread(Sub() AppDomain.CurrentDomain.ExecuteAssembly(Path.Combine(bin, "StandInServer.exe"), {CStr(port), ServerData}))
+        t.IsBackground = True
+        t.Start()
+        server = "http://127.0.0.1:" & port & "/"
+        For i As Integer = 1 To 50
+            Try
+                Using c As New Net.Sockets.TcpClient("127.0.0.1", port) : Exit For : End Using
+            Catch
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+        Return server
     End Function
 
     Public Sub CloseMainForm()
