@@ -346,7 +346,7 @@ ErrorHandler:
     End Sub
 
     Private Sub nextFlickerFile(Richtung As Integer)
-        flickerPointer = flickerPointer + 1
+        flickerPointer = flickerPointer + Richtung
         ' The pointer wraps around: with flickerMax = 4, the step after 3 goes back to 0.
         If flickerPointer > flickerMax - 1 Then flickerPointer = 0 Else If flickerPointer < 0 Then flickerPointer = flickerMax - 1
 

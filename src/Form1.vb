@@ -181,9 +181,9 @@ Err_handler:
     Private Sub Form1_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         Select Case e.KeyCode
             Case Keys.PageDown  ' naechstes Bild auswählen
-                nextFlickerFile(1)
+                If flickerAuto Then nextFlickerFile(1) Else Form1__KeyUp(Me, sender, e, Control.MousePosition, Me)
             Case Keys.PageUp  ' vorheriges Bild auswählen
-                nextFlickerFile(-1)
+                If flickerAuto Then nextFlickerFile(-1) Else Form1__KeyUp(Me, sender, e, Control.MousePosition, Me)
             Case Keys.N
                 ' The comparison needs Ctrl alone. Ctrl+Shift+N, for example, falls through to no
                 ' action.
@@ -213,12 +213,14 @@ Err_handler:
     ''' </summary>
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         MsgBoxO = Me : ChgIsFree = True
+        lblValues.UseCompatibleTextRendering = True ' Mono draws no text in this auto-sized 3D label otherwise
         calcMainFormSize(Me, True)
         ScreenSize(Me)
         initPatient()
         Timer5min_Tick(sender, e)
         oldInd = getlastLANLETRA(Me)
         If Not loadFile(Me, UserDateiname, 0, "", "", False) Then initPatient()
+        If Top + Height > Screen.PrimaryScreen.Bounds.Height Then Top = 0 ' Mono applies the new height only later
         Form1_SetLanguage()
         DrMailAddress = cvtNothingStr(ReadFromIniFile(iniFile, "System", "DrMail", "", IniRetVal.eMailString))
         EMail1.Text = MyMailAddress : EMail1_LostFocus(sender, e)

@@ -260,7 +260,7 @@ errhand:
                         scotmanuell(iDrawScotomCount).X = e.X
                         scotmanuell(iDrawScotomCount).Y = e.Y
                     End If
-                Else
+                ElseIf frm.cbHori.Checked And frm.cbVert.Checked Then
                     ' Metamorphose
                     scotomaOld_Meta = scotomaCur_Meta
                     iScot = GetCurScotoma(frm, scotoma_Meta, StartMouseX, StartMouseY)
@@ -356,7 +356,7 @@ errhand:
                     End If
                 Else
                     'Sind nicht mehr als 3 Punkte bekannt, dann nur den Referenzpunkt setzen
-                    If frm.CheckBox1.Checked Then
+                    If Not frm.CheckBox1.Checked Then
                         scotoma_Meta(scotomaCur_Meta, 0) = scotmanuell(0).X
                         scotoma_Meta(scotomaCur_Meta, 1) = scotmanuell(0).Y
                     Else
@@ -468,9 +468,9 @@ errhand:
         End If
 
         If e.KeyCode = Keys.Delete Then
-            If frm.CheckBox1.Checked Then
+            If Not frm.CheckBox1.Checked Then
                 ' Metamorphose
-                InitScotomaField(frm, scotoma_Meta, scotomaCur)
+                InitScotomaField(frm, scotoma_Meta, scotomaCur_Meta)
             Else
                 InitScotomaField(frm, scotoma, scotomaCur)
             End If
@@ -502,7 +502,7 @@ errhand:
             End If
 
             If e.KeyCode = Keys.A Then
-                If frm.CheckBox1.Checked Then
+                If Not frm.CheckBox1.Checked Then
                     ' Centres the current scotoma and makes it grid sized; AFeldDim 25 gives 12.5,
                     ' stored as 12 by half-to-even rounding.
                     scotoma_Meta(scotomaCur_Meta, 0) = (AFeldDim / 2) ' Scotom-Center

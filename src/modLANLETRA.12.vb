@@ -480,9 +480,9 @@ ErrHandler:
         monRect.Height = System.Windows.Forms.Screen.AllScreens(BiggestScreen).Bounds.Height
         Dim pf As Boolean = False
         Dim uighe As Integer = frm.StatusStrip1.Height + frm.MenuStrip1.Height + frm.lblValues.Height
-        Dim f As Double = System.Windows.Forms.Screen.AllScreens(BiggestScreen).Bounds.Width / System.Windows.Forms.Screen.AllScreens(BiggestScreen).Bounds.Height
-        ' This is the primary screen height scaled by the biggest screen's aspect ratio, minus the
-        ' bars. A 1920x1080 biggest screen with a 1080 px primary screen gives 1920 - uighe.
+        Dim f As Double = System.Windows.Forms.Screen.AllScreens(BiggestScreen).Bounds.Height / System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height
+        ' This is the primary screen height scaled to the biggest screen's height, minus the
+        ' bars. A 1920x1080 biggest screen with a 1080 px primary screen gives 1080 - uighe.
         WorkScreenHeight = CInt(System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height * f) - uighe
         AFeldDim = WorkScreenHeight - uighe
         WriteLog("ModLANLETRA.calcMainFormSize.New AFeldDim: " & AFeldDim, 900, 0, 0, True)

@@ -1,3 +1,12 @@
+Friend Module GridActions
+    '''<summary>A left click on the grid as WinForms raises it: press, click, release.</summary>
+    Sub ClickAt(f As Form1, x As Integer, y As Integer)
+        For Each ev In {"OnMouseDown", "OnMouseClick", "OnMouseUp"}
+            Raise(f.PicB1, ev, New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
+        Next
+    End Sub
+End Module
+
 Public Class GridTests
     <Fact>
     Public Sub StartGivesReadyGridForBothEyes()
@@ -18,7 +27,7 @@ Public Class GridTests
         f.cbHori.Checked = True
         Dim before As Point(,,) = CType(AmslerBezierFeldH.Clone(), Point(,,))
         Dim p As Point = AmslerBezierFeldH(3, 2, 1)
-        Raise(f.PicB1, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y + 4, 0))
+        ClickAt(f, p.X, p.Y + 4)
         Assert.NotEqual(before.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
         Assert.True(HasChanged)
         Assert.True(f.cmdSave.Enabled)
@@ -68,10 +77,10 @@ Public Class GridTests
         f.cbHori.Checked = True
         Dim before As Point(,,) = CType(AmslerBezierFeldH.Clone(), Point(,,))
         Dim p As Point = AmslerBezierFeldH(3, 2, 1)
-        Raise(f.PicB1, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y + 4, 0))
+        ClickAt(f, p.X, p.Y + 4)
         f.cmdNull.PerformClick()
         Assert.Equal(before.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
-        Raise(f.PicB1, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y + 4, 0))
+        ClickAt(f, p.X, p.Y + 4)
         f.NewExamToolStripMenuItem.PerformClick()
         Assert.Equal(before.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
         Assert.Equal(St(25), f.RTB1.Text)
@@ -79,7 +88,7 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub OwnEmailIsCheckedAndStored()
+    Public Sub OwnDataIsCheckedStoredAndBackOnNextStart()
         StartFresh()
         Dim f As Form1 = MainForm()
         Dim shown As String = ""
@@ -93,6 +102,93 @@ Public Class GridTests
         f.EMail1.Text = "me@example.org"
         Raise(f.EMail1, "OnValidated", EventArgs.Empty)
         Assert.Equal("me@example.org", ReadFromIniFile(iniFile, "System", "MyMail", "", IniRetVal.Text))
+        f.cmbPatientText.Text = "anna"
+        Raise(f.cmbPatientText, "OnLostFocus", EventArgs.Empty)
+        Dim name As String = f.cmbPatientText.Text
+        CloseMainForm()
+        f = MainForm()
+        Assert.Equal("me@example.org", f.EMail1.Text)
+        Assert.Equal(name, f.cmbPatientText.Text)
+        CloseMainForm()
+    End Sub
+End Class
+
+Public Class GridInputTests
+    <Fact>
+    Public Sub WheelBendsTheLineUnderThePointer()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.cbHori.Checked = True
+        Dim values As String = f.lblValues.Text
+        Dim before As Point(,,) = CType(AmslerBezierFeldH.Clone(), Point(,,))
+        Dim p As Point = AmslerBezierFeldH(3, 2, 1)
+        Raise(f.PicB1, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, p.X, p.Y + 4, 120))
+        Assert.NotEqual(before.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
+        Assert.NotEqual(values, f.lblValues.Text)
+        Assert.True(f.cmdSave.Enabled)
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub PageDownBendsAndArrowMovesToTheNextLine()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.cbHori.Checked = True
+        Dim before As Point(,,) = CType(AmslerBezierFeldH.Clone(), Point(,,))
+        Dim p As Point = AmslerBezierFeldH(3, 2, 1)
+        Cursor.Position = New Point(f.Left + f.PicB1.Left + p.X, f.Top + f.PicB1.Top + p.Y + 4)
+        Raise(f.cmdNull, "OnKeyUp", New KeyEventArgs(Keys.PageDown))
+        Assert.NotEqual(before.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
+        Dim y As Integer = Cursor.Position.Y
+        Raise(f.cmdNull, "OnKeyUp", New KeyEventArgs(Keys.Down))
+        Assert.True(Cursor.Position.Y > y)
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub DrawnOutlineBecomesScotomaThatKeysClearAndFill()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.CheckBox1.Checked = True
+        Raise(f.PicB1, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 200, 150, 0))
+        For a As Integer = 0 To 360 Step 20
+            Dim x As Integer = 150 + CInt(50 * Math.Cos(a * Math.PI / 180))
+            Dim y As Integer = 150 + CInt(30 * Math.Sin(a * Math.PI / 180))
+            Raise(f.PicB1, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, x, y, 0))
+        Next
+        Raise(f.PicB1, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 200, 150, 0))
+        Assert.InRange(scotoma(scotomaCur, 0), 140, 160)
+        Assert.InRange(scotoma(scotomaCur, 1), 140, 160)
+        Assert.InRange(scotoma(scotomaCur, 2), 80, 120)
+        Assert.True(HasChanged)
+        Raise(f.cmdNull, "OnKeyUp", New KeyEventArgs(Keys.Control Or Keys.A))
+        Assert.Equal(AFeldDim, scotoma(scotomaCur, 2))
+        Raise(f.cmdNull, "OnKeyUp", New KeyEventArgs(Keys.Delete))
+        Assert.Equal(1, scotoma(scotomaCur, 2))
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub BothDirectionsClickPlacesTheDistortionAreaAndWheelSizesIt()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.cbHori.Checked = True : f.cbVert.Checked = True
+        ClickAt(f, 120, 130)
+        Assert.Equal(120, scotoma_Meta(scotomaCur_Meta, 0), 2)
+        Assert.Equal(130, scotoma_Meta(scotomaCur_Meta, 1), 2)
+        Raise(f.PicB1, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 220, 130, 120))
+        Assert.True(scotoma_Meta(scotomaCur_Meta, 2) > 100)
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub WithoutLicenceTheIndexIsZeroed()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        AvailFunct(0) = False
+        f.PicB1.Refresh()
+        Application.DoEvents()
+        Assert.Contains(St(97) & ": 0" & deciDelim & "000", f.lblValues.Text)
         CloseMainForm()
     End Sub
 End Class

@@ -13,6 +13,7 @@ Public Module TestEnv
     ''' <summary>A new user: empty documents folder, no password yet, then initProgram
     ''' (with the ini's ServerURL pointing at the server stand-in when asked).</summary>
     Public Sub StartFresh(Optional withServer As Boolean = False)
+        If Application.OpenForms.OfType(Of Form1).Any() Then CloseMainForm()
         EigeneDateienPfad = Path.Combine(Path.GetTempPath(), "lanletra-" & Guid.NewGuid.ToString("N")) & "/"
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("SOFTWARE\mellano", False)
         If withServer Then WriteToIniFile(EigeneDateienPfad & "LANLETRA-Dateien/LANLETRA-User.ini", "System", "ServerURL", ServerUrl())
