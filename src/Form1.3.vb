@@ -366,11 +366,9 @@ ErrorHandler:
 
         ReDim mFiles(dateien.Length - 1)
         For i = 0 To dateien.Length - 1
-            dT = File.GetLastWriteTime(dateien(i)) : cDT = CStr(dT)
-            ' The key assumes the culture's date text is laid out day.month.year, so characters
-            ' 7-10, 4-5 and 1-2 give year, month and day: "dd.MM.yyyy" becomes "yyyyMMdd", which
-            ' sorts as plain text.
-            cDT = Mid_(cDT, 7, 4) + Mid_(cDT, 4, 2) + Mid_(cDT, 1, 2) + Mid_(cDT, 12, 0)
+            dT = File.GetLastWriteTime(dateien(i))
+            ' The key "yyyyMMddHHmmss" sorts as plain text in any culture.
+            cDT = dT.ToString("yyyyMMddHHmmss")
             mFiles(i) = cDT & dDelim & dateien(i)
         Next
 

@@ -1,23 +1,119 @@
 Public Class FileTests
+    '''<summary>Answers the open-file dialog (Mono's own form) with the given file.</summary>
+    Private Shared Function Choose(file As String) As Action(Of Form)
+        Return Sub(d)
+                   d.Controls.OfType(Of ComboBox).First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso Not c.Text.Contains("*")).Text = file
+                   d.Controls.OfType(Of Button).First(Function(b) b.Text = "Open").PerformClick()
+               End Sub
+    End Function
+
     <Fact>
-    Public Sub SavedResultOpensWithItsKeyOnly()
+    Public Sub SaveThenOpenThroughTheButtonsGivesTheResultBack()
         StartFresh()
         Dim f As Form1 = MainForm()
         AmslerBezierFeldH(2, 3, 1) = New Point(11, 22)
         scotoma(0, 0) = 123 : scotoma(0, 2) = 40
         f.RTB1.Text = "blurred corner"
         f.CheckBox2.Checked = True
-        Assert.True(SaveFile(f, , , , , Environment.UserDomainName, True))
-        Dim file As String = GetSubFiles(MyDocFolder, "*.akf", 0, False)(0)
+        f.cmdSave.PerformClick()
+        Dim file As String = MyDocFolder & Environment.UserDomainName & "_" & Today.ToString("yyyy-MM-dd") & ".akf"
+        Assert.True(FileEx(file))
+        Assert.True(FileEx(AccFile))
+        Assert.True(FileEx(StammDatenFile))
+        Assert.NotEmpty(Directory.GetFiles(HistoryFolder, "*.rtf"))
+        Assert.False(f.cmdSave.Enabled)
         f.initPatient()
-        Assert.True(loadFile(f, file))
+        Answer(Choose(file))
+        f.cmdOpen.PerformClick()
         Assert.Equal(New Point(11, 22), AmslerBezierFeldH(2, 3, 1))
         Assert.Equal(123, scotoma(0, 0))
         Assert.Equal("blurred corner", f.RTB1.Text.TrimEnd())
         Assert.True(CurrentInversStateRA)
         Assert.False(HasChanged)
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub FileOfAnotherKeyIsReportedAndTheGridStaysUsable()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.cmdSave.PerformClick()
         aesKey = Text.Encoding.UTF8.GetBytes("another key")
-        Assert.False(loadFile(f, file))
+        Dim shown As String = ""
+        Answer(Choose(GetSubFiles(MyDocFolder, "*.akf", 0, False)(0)),
+               Sub(d)
+                   shown = d.Controls.OfType(Of Label).Select(Function(l) l.Text).FirstOrDefault()
+                   d.DialogResult = DialogResult.OK
+               End Sub)
+        f.cmdOpen.PerformClick()
+        Assert.Equal(St(41), shown)
+        f.cbHori.Checked = True
+        Dim before As Point(,,) = CType(AmslerBezierFeldH.Clone(), Point(,,))
+        ClickAt(f, AmslerBezierFeldH(3, 2, 1).X, AmslerBezierFeldH(3, 2, 1).Y + 4)
+        Assert.NotEqual(before.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
+        CloseMainForm()
+    End Sub
+
+    ''' <summary>Saves the shown result as the file of an earlier day.</summary>
+    Private Shared Sub SaveAsDay(f As Form1, remark As String, day As Date)
+        f.RTB1.Text = remark
+        f.SpeichernToolStripMenuItem.PerformClick()
+        Dim today As String = MyDocFolder & Environment.UserDomainName & "_" & Date.Today.ToString("yyyy-MM-dd") & ".akf"
+        Dim other As String = MyDocFolder & Environment.UserDomainName & "_" & day.ToString("yyyy-MM-dd") & ".akf"
+        File.Move(today, other)
+        File.SetLastWriteTime(other, day)
+    End Sub
+
+    <Fact>
+    Public Sub FlickerCyclesThroughTheSavedDaysAndStopsOnToday()
+        StartFresh()
+        flickerMax = 4 : ReDim flickerFina(flickerMax - 1) ' as at program start
+        Dim f As Form1 = MainForm()
+        For Each d As Date In {#11/29/2025#, #11/30/2025#, #12/1/2025#}
+            SaveAsDay(f, d.ToString("yyyy-MM-dd"), d)
+        Next
+        f.RTB1.Text = "today"
+        f.FlickerToolStripMenuItem.PerformClick()
+        Assert.True(f.TimerFlicker.Enabled)
+        f.TimerFlicker.Enabled = False
+        Dim seen As New List(Of String)
+        For i As Integer = 1 To 3
+            seen.Add(f.RTB1.Text.TrimEnd())
+            Raise(f.cmdNull, "OnKeyUp", New KeyEventArgs(Keys.PageDown))
+        Next
+        Assert.Equal({"2025-11-30", "2025-12-01", "today"}, seen.OrderBy(Function(t) t)) ' the newest three
+        f.FlickerToolStripMenuItem.PerformClick()
+        Assert.False(f.TimerFlicker.Enabled)
+        Assert.Equal("today", f.RTB1.Text.TrimEnd())
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub FlickerNeedsTwoResults()
+        StartFresh()
+        flickerMax = 4 : ReDim flickerFina(flickerMax - 1)
+        Dim f As Form1 = MainForm()
+        Dim shown As String = ""
+        Answer(Sub(d)
+                   shown = d.Controls.OfType(Of Label).Select(Function(l) l.Text).FirstOrDefault()
+                   d.DialogResult = DialogResult.OK
+               End Sub)
+        f.FlickerToolStripMenuItem.PerformClick()
+        Assert.Equal(St(338), shown)
+        Assert.False(f.TimerFlicker.Enabled)
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub AutoSaveFromTheIniSavesOnTheFiveMinuteTimer()
+        StartFresh()
+        WriteToIniFile(iniFile, "System", "AutoSave", "True")
+        Dim f As Form1 = MainForm()
+        If FileEx(UserDateiname) Then File.Delete(UserDateiname)
+        f.RTB1.Text = "saved by the timer"
+        Raise(f.Timer5min, "OnTick", EventArgs.Empty)
+        Assert.True(loadFile(f, UserDateiname))
+        Assert.Equal("saved by the timer", f.RTB1.Text.TrimEnd())
         CloseMainForm()
     End Sub
 End Class
