@@ -31,7 +31,7 @@ Partial Module ModLANLETRA
                     For Each host As String In {"main-server.example", "backup-server.example"}
                         url = Replace(Replace(url, "https://" & host & "/", server), "http://" & host & "/", server)
                     Next
-                    fld.SetValue(Nothing, url)
+                    If url <> cvtNothingStr(fld.GetValue(Nothing)) Then fld.SetValue(Nothing, url)
                 End If
             Next
         End If
