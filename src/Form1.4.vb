@@ -298,7 +298,7 @@ Err:
     ''' Onlineticketsystem aufrufen
     ''' </summary>
     Private Sub TicketSystemToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TicketSystemToolStripMenuItem.Click
-        System.Diagnostics.Process.Start(TicketsystemURL)
+        clsNetwork.ShowWebPage(TicketsystemURL)
     End Sub
 
     ''' <summary>

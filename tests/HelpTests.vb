@@ -84,6 +84,16 @@ Public Class HelpTests
         CloseMainForm()
     End Sub
 
+    <Fact>
+    Public Sub TicketSystemAndLogoWithoutBrowserBreakNothing()
+        StartFresh(True)
+        Dim f As Form1 = MainForm()
+        f.TicketSystemToolStripMenuItem.PerformClick()
+        Raise(f.PBLogoMellano, "OnClick", EventArgs.Empty)
+        Assert.True(f.Visible)
+        CloseMainForm()
+    End Sub
+
     '''<summary>The e-mail stand-in (python3-aiosmtpd) on a free port of 127.0.0.1, storing mails in maildir.</summary>
     Private Function StartSmtp(maildir As String, ByRef port As Integer) As Process
         Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
