@@ -26,10 +26,10 @@ Partial Module ModLANLETRA
         Dim server As String = cvtNothingStr(ReadFromIniFile(iniFile, "System", "ServerURL", "", IniRetVal.Text))
         If server.Length > 0 Then
             For Each fld As Reflection.FieldInfo In GetType(ModLANLETRA).GetFields()
-                If fld.FieldType Is GetType(String) AndAlso Not fld.IsLiteral AndAlso fld.GetValue(Nothing) IsNot Nothing Then
+                If fld.FieldType Is GetType(String) AndAlso Not fld.IsLiteral Then
                     Dim url As String = cvtNothingStr(fld.GetValue(Nothing))
                     For Each host As String In {"main-server.example", "backup-server.example"}
-                        url = url.Replace("https://" & host & "/", server).Replace("http://" & host & "/", server)
+                        url = Replace(Replace(url, "https://" & host & "/", server), "http://" & host & "/", server)
                     Next
                     If url <> cvtNothingStr(fld.GetValue(Nothing)) Then fld.SetValue(Nothing, url)
                 End If
