@@ -13,6 +13,7 @@ Partial Public Class Form1
         On Error GoTo Err_
 
         WriteLog("Do Form1_PrintDocument1_PrintPage", 1100, 0, 0, True)
+        printActive = True
         Dim _bVertScotoma As Boolean
         Dim oldColorMode As Boolean = CheckBox2.Checked
         Dim oldRAState As Boolean
@@ -25,6 +26,7 @@ Partial Public Class Form1
 
 
         Dim tColorMode As Boolean = CheckBox1.Checked
+        Dim oldHori As Boolean = cbHori.Checked, oldVert As Boolean = cbVert.Checked
         Dim _FontFace As String = "Arial"
         Dim FontFaceBold As String = "Arial Bold"
         Dim StartNameTextX As Integer = 75
@@ -167,6 +169,8 @@ Partial Public Class Form1
 
             End If
 
+            ' The picture is repainted for this page's eye and mode before it is drawn.
+            PicB1.Refresh()
             Dim DefaultFocusThx As Boolean
             e.HasMorePages = True
             DefaultFocusThx = False
@@ -247,9 +251,11 @@ Partial Public Class Form1
         ' With On Error Resume Next, these restore steps still run after an error earlier on
         ' the page.
         CheckBox1.Checked = tColorMode
+        cbHori.Checked = oldHori : cbVert.Checked = oldVert
         If Not oldColorMode = CheckBox2.Checked Then CheckBox2.Checked = oldColorMode
         If Not oldRAState = RA.Checked Then RA.Checked = oldRAState
         ShowIndex = oldShowIndex
+        printActive = False
 
         Exit Sub
 Err_:       WriteLog("Form1.PrintDocument1_PrintPage: " & Err.Description, logmode, Err.Number, 0, True)
@@ -288,14 +294,16 @@ Err_:       WriteLog("Form1.PrintDocument1_PrintPage: " & Err.Description, logmo
                     .Document = PrintDocument1
                     ' The preview toolbar items are addressed by position, so this depends on
                     ' the layout of the framework dialog's ToolStrip, with item 0 being its
-                    ' print button.
-                    tControlToolStrip = CType(.Controls.Item(1), ToolStrip)
-                    tControlToolStrip.Items.Item(0).Enabled = True
-                    tControlToolStrip.Items.Item(4).Enabled = False
-                    tControlToolStrip.Items.Item(5).Enabled = False
-                    tControlToolStrip.Items.Item(6).Enabled = False
-                    tControlToolStrip.Items.Item(7).Enabled = False
-                    tControlToolStrip = Nothing
+                    ' print button. Mono's dialog has a ToolBar there instead and is left as it is.
+                    If TypeOf .Controls.Item(1) Is ToolStrip Then
+                        tControlToolStrip = CType(.Controls.Item(1), ToolStrip)
+                        tControlToolStrip.Items.Item(0).Enabled = True
+                        tControlToolStrip.Items.Item(4).Enabled = False
+                        tControlToolStrip.Items.Item(5).Enabled = False
+                        tControlToolStrip.Items.Item(6).Enabled = False
+                        tControlToolStrip.Items.Item(7).Enabled = False
+                        tControlToolStrip = Nothing
+                    End If
                     .WindowState = FormWindowState.Maximized
                     ' The document name is Me.Text filtered to the listed characters.
                     .Document.DocumentName = Erlaubt(Me.Text, " abcdefghijklmnopqrstuvwxyzABCDEFHGIJKLMNOPQRSTUVWXYZ1234567890,;.-_+)(äöüÄÖÜ\&[]~", "", False)

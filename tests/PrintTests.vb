@@ -1,0 +1,108 @@
+Imports System.Drawing.Printing
+
+Public Class PrintTests
+    <Fact>
+    Public Sub PrintGivesFourPagesWithTheirTextsAndKeepsTheWindow()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.RTB1.Text = "blurred corner"
+        f.LA.Checked = True
+        f.CheckBox2.Checked = True
+        Dim preview As New PreviewPrintController
+        f.PrintDocument1.PrintController = preview
+        f.cmdPrint.PerformClick()
+        Dim pages() As Bitmap = preview.GetPreviewPageInfo().Select(Function(p) CType(p.Image, Bitmap)).ToArray()
+        Assert.Equal(4, pages.Length)
+        For i As Integer = 0 To 3
+            Assert.True(Shows(pages(i), If(i Mod 2 = 0, St(21), St(20)) & " " & St(130) & " " & Date.Today, centred:=True))
+            Assert.True(Shows(pages(i), St(24) & " " & f.cmbPatient.Text, FontStyle.Bold))
+            Assert.True(Shows(pages(i), If(i < 2, St(353), St(3))))
+            Assert.True(Shows(pages(i), "blurred corner"))
+            Assert.True(Shows(pages(i), St(327) & ": " & (i + 1)))
+        Next
+        ' The grid view shows no lines while no direction is ticked, the scotoma view shows
+        ' them all; the left eye is inverted.
+        Assert.NotEqual(GridRow(pages(0)), GridRow(pages(2)))
+        Assert.NotEqual(GridRow(pages(1)), GridRow(pages(3)))
+        Assert.NotEqual(GridRow(pages(0)), GridRow(pages(1)))
+        Assert.True(f.LA.Checked)
+        Assert.False(f.CheckBox1.Checked Or f.cbHori.Checked Or f.cbVert.Checked)
+        Assert.True(f.CheckBox2.Checked)
+        Assert.False(CurrentInversStateRA)
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub PrintNeedsTheLicenceAndAnInstalledPrinter()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        Dim preview As New PreviewPrintController
+        f.PrintDocument1.PrintController = preview
+        AvailFunct(0) = False
+        f.DruckenToolStripMenuItem.PerformClick()
+        Assert.Empty(preview.GetPreviewPageInfo())
+        AvailFunct(0) = True
+        SelPrinter = "Gone"
+        Dim shown As String = ""
+        Answer(Sub(d)
+                   shown = d.Controls.OfType(Of Label).First().Text
+                   d.DialogResult = DialogResult.OK
+               End Sub)
+        Raise(f, "OnKeyUp", New KeyEventArgs(Keys.P Or Keys.Control))
+        Assert.Contains(St(330), shown)
+        Assert.Empty(preview.GetPreviewPageInfo())
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub PrinterChoiceListsThePrintersAndIsKeptInTheIni()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        Dim listed As New List(Of String)
+        Answer(Sub(d)
+                   Dim sel As frmPrinterSel = CType(d, frmPrinterSel)
+                   listed.AddRange(sel.cboPrinters.Items.Cast(Of String))
+                   sel.btnOK.PerformClick()
+               End Sub)
+        f.DruckerwaehlenToolStripMenuItem.PerformClick()
+        Assert.Contains("PDF", listed)
+        Assert.Equal("PDF", ReadFromIniFile(localinifile, "System", "Printer", "", IniRetVal.Text))
+        CloseMainForm()
+    End Sub
+
+    ''' <summary>True when the page shows the text as PrintPage draws it (Arial 10), found anywhere on the page.</summary>
+    Private Function Shows(page As Bitmap, text As String, Optional style As FontStyle = FontStyle.Regular, Optional centred As Boolean = False) As Boolean
+        Dim probe As New Bitmap(page.Width, 80)
+        Using g As Graphics = Graphics.FromImage(probe)
+            g.Clear(Color.White)
+            g.DrawString(text, New Font("Arial", 10, style), Brushes.Black, 0, 40, New StringFormat With {.LineAlignment = If(centred, StringAlignment.Center, StringAlignment.Near)})
+        End Using
+        Dim p() As Integer = Pixels(page), t() As Integer = Pixels(probe)
+        Dim ink = Enumerable.Range(0, t.Length).Where(Function(k) t(k) <> -1).Select(Function(k) New Point(k Mod probe.Width, k \ probe.Width)).ToArray()
+        Dim x0 As Integer = ink.Min(Function(q) q.X), y0 As Integer = ink(0).Y
+        Dim w As Integer = ink.Max(Function(q) q.X) - x0, h As Integer = ink.Last.Y - y0
+        For y As Integer = 0 To page.Height - 1 - h
+            For x As Integer = 0 To page.Width - 1 - w
+                Dim ok As Boolean = True
+                For Each q As Point In ink
+                    If p((y + q.Y - y0) * page.Width + x + q.X - x0) <> t(q.Y * probe.Width + q.X) Then ok = False : Exit For
+                Next
+                If ok Then Return True
+            Next
+        Next
+        Return False
+    End Function
+
+    Private Function Pixels(b As Bitmap) As Integer()
+        Dim d = b.LockBits(New Rectangle(0, 0, b.Width, b.Height), Imaging.ImageLockMode.ReadOnly, Imaging.PixelFormat.Format32bppArgb)
+        Dim a(b.Width * b.Height - 1) As Integer
+        Runtime.InteropServices.Marshal.Copy(d.Scan0, a, 0, a.Length)
+        b.UnlockBits(d)
+        Return a
+    End Function
+
+    ''' <summary>One row of pixels across the middle of the printed grid.</summary>
+    Private Function GridRow(page As Bitmap) As String
+        Return String.Join(",", Enumerable.Range(0, page.Width).Select(Function(x) page.GetPixel(x, page.Height \ 3).ToArgb))
+    End Function
+End Class
