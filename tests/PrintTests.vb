@@ -70,6 +70,87 @@ Public Class PrintTests
         CloseMainForm()
     End Sub
 
+    <Fact>
+    Public Sub CloseWithoutChangesAsksToQuit()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        forcePrgEnd = False
+        Dim asked As String = ""
+        Answer(Sub(d)
+                   asked = d.Controls.OfType(Of Label).First().Text
+                   d.DialogResult = DialogResult.No
+               End Sub)
+        f.Close()
+        Assert.Equal(St(28), asked)
+        Assert.True(f.Visible)
+        Answer(Reply(DialogResult.Yes))
+        f.Close()
+        Assert.True(f.IsDisposed)
+        Finish(f)
+    End Sub
+
+    <Fact>
+    Public Sub CloseWithChangesOffersToSave()
+        For Each answ As DialogResult In {DialogResult.Cancel, DialogResult.No, DialogResult.Yes}
+            StartFresh()
+            Dim f As Form1 = MainForm()
+            forcePrgEnd = False
+            Raise(f.CheckBox2, "OnClick", EventArgs.Empty)
+            Dim asked As String = ""
+            Answer(Sub(d)
+                       asked = d.Controls.OfType(Of Label).First().Text
+                       d.DialogResult = answ
+                   End Sub)
+            f.Close()
+            Assert.Equal(St(30), asked)
+            Assert.Equal(answ = DialogResult.Cancel, f.Visible)
+            Assert.Equal(answ = DialogResult.Yes, GetSubFiles(MyDocFolder, "*.akf", 0, False).Any(Function(x) x > ""))
+            Finish(f)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub CloseAfterValuesDifferFromTheLastResultOffersSendAndPrint()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.cbHori.Checked = True
+        For Each c As Point In {AmslerBezierFeldH(3, 2, 1), AmslerBezierFeldH(5, 4, 1), AmslerBezierFeldH(7, 6, 1)}
+            Raise(f.PicB1, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, c.X, c.Y + 6, 0))
+        Next
+        SaveFile(f, , , , , Environment.UserDomainName, True)
+        Dim earlier As String = MyDocFolder & Environment.UserDomainName & "_earlier.akf"
+        File.Move(GetSubFiles(MyDocFolder, "*.akf", 0, False)(0), earlier)
+        File.SetLastWriteTime(earlier, Now.AddDays(-3))
+        CloseMainForm()
+        f = MainForm()
+        forcePrgEnd = False
+        MyMailAddress = "me@example.org" : DrMailAddress = ""
+        Dim preview As New PreviewPrintController
+        f.PrintDocument1.PrintController = preview
+        Dim ticks As String = "", sendAsked As Boolean = False
+        Answer(Reply(DialogResult.Yes),
+               Sub(d)
+                   Dim dlg As frmDialog = CType(d, frmDialog)
+                   ticks = dlg.lblMsg.Text & "|" & dlg.CheckBox1.Text & "|" & dlg.CheckBox2.Text
+                   dlg.CheckBox1.Checked = True : dlg.CheckBox2.Checked = True
+                   dlg.OK_Button.PerformClick()
+               End Sub,
+               Sub(d)
+                   sendAsked = TypeOf d Is frmMailAddr
+                   d.DialogResult = DialogResult.Cancel
+               End Sub)
+        f.Close()
+        Assert.Equal(St(234) & "|" & St(196) & "|" & St(309), ticks)
+        Assert.True(sendAsked)
+        Assert.Equal(4, preview.GetPreviewPageInfo().Length)
+        Finish(f)
+    End Sub
+
+    ''' <summary>Closes the main window unless the test has closed it already.</summary>
+    Private Sub Finish(f As Form1)
+        If f.IsDisposed Then WindowsApplication1.My.MyProject.Forms.Form1 = Nothing Else CloseMainForm()
+    End Sub
+
     ''' <summary>True when the page shows the text as PrintPage draws it (Arial 10), found anywhere on the page.</summary>
     Private Function Shows(page As Bitmap, text As String, Optional style As FontStyle = FontStyle.Regular, Optional centred As Boolean = False) As Boolean
         Dim probe As New Bitmap(page.Width, 80)
