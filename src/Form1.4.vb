@@ -189,7 +189,8 @@ Err:
 
         Dim objfrmPrinterSel As New frmPrinterSel
 
-        objfrmPrinterSel.ShowDialog()
+        ' With no printer the dialog has already shown St(61) and closed itself.
+        If Not objfrmPrinterSel.IsDisposed Then objfrmPrinterSel.ShowDialog()
 
         WriteToIniFile(localinifile, "System", "Printer", SelPrinter, 3)
 
