@@ -96,16 +96,9 @@ Public Class HelpTests
 
     '''<summary>The e-mail stand-in (python3-aiosmtpd) on a free port of 127.0.0.1, storing mails in maildir.</summary>
     Private Function StartSmtp(maildir As String, ByRef port As Integer) As Process
-        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        probe.Start() : port = CType(probe.LocalEndpoint, Net.IPEndPoint).Port : probe.Stop()
+        port = FreePort()
         Dim p As Process = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.1:" & port & " -c aiosmtpd.handlers.Mailbox " & maildir) With {.UseShellExecute = False})
-        For i As Integer = 1 To 50
-            Try
-                Using c As New Net.Sockets.TcpClient("127.0.0.1", port) : Exit For : End Using
-            Catch
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
+        WaitForPort(port)
         Return p
     End Function
 End Class

@@ -115,7 +115,7 @@ Public Class PrintTests
         Dim f As Form1 = MainForm()
         f.cbHori.Checked = True
         For Each c As Point In {AmslerBezierFeldH(3, 2, 1), AmslerBezierFeldH(5, 4, 1), AmslerBezierFeldH(7, 6, 1)}
-            Raise(f.PicB1, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, c.X, c.Y + 6, 0))
+            ClickAt(f, c.X, c.Y + 6)
         Next
         SaveFile(f, , , , , Environment.UserDomainName, True)
         Dim earlier As String = MyDocFolder & Environment.UserDomainName & "_earlier.akf"

@@ -38,10 +38,7 @@ Public Module TestEnv
     ''' serving a copy of its data folder (ServerData).</summary>
     Public Function ServerUrl() As String
         If server <> "" Then Return server
-        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        probe.Start()
-        Dim port As Integer = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
-        probe.Stop()
+        Dim port As Integer = FreePort()
         Dim bin As String = AppDomain.CurrentDomain.BaseDirectory
         ServerData = Path.Combine(Path.GetTempPath(), "lanletra-www-" & port)
         FileIO.FileSystem.CopyDirectory(Path.Combine(bin, "..", "..", "..", "..", "stubs", "server", "www"), ServerData, True)
@@ -49,6 +46,19 @@ Public Module TestEnv
         t.IsBackground = True
         t.Start()
         server = "http://127.0.0.1:" & port & "/"
+        WaitForPort(port)
+        Return server
+    End Function
+
+    Public Function FreePort() As Integer
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        FreePort = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+    End Function
+
+    '''<summary>Waits up to five seconds until a listener answers on the port of 127.0.0.1.</summary>
+    Public Sub WaitForPort(port As Integer)
         For i As Integer = 1 To 50
             Try
                 Using c As New Net.Sockets.TcpClient("127.0.0.1", port) : Exit For : End Using
@@ -56,8 +66,7 @@ Public Module TestEnv
                 Threading.Thread.Sleep(100)
             End Try
         Next
-        Return server
-    End Function
+    End Sub
 
     Public Sub CloseMainForm()
         forcePrgEnd = True
