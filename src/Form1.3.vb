@@ -258,6 +258,7 @@ ErrorHandler:
 
     Private Sub ChgPasswordToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ChgPasswordToolStripMenuItem.Click
         ChangePwd()
+        AutoLoginToolStripMenuItem.Checked = ReadFromIniFile(iniFile, "System", "AutoLogin", "false", IniRetVal.Logisch, "", 0)
     End Sub
 
     Private Sub AutoLoginToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AutoLoginToolStripMenuItem.Click

@@ -113,6 +113,7 @@ Public Class frmLogin
                 typedinPwd3 = ""
                 If FileEx(tmpPwdFile) Then Kill(tmpPwdFile)
                 MsgBox_(mellanoFont, St(103), Me, MessageBoxButtons.OK, St(39), MessageBoxIcon.Asterisk)
+                Me.Close() : Exit Sub
             End If
         End If
         If howToUseLoginFrm = loginas.login Then
@@ -128,6 +129,7 @@ Public Class frmLogin
 
         WriteToIniFile(iniFile, "System", "AutoLogin", cbAutoLogin.Checked, 3, False, "", 0)
         If cbAutoLogin.CheckState = CheckState.Unchecked And FileEx(AutoLoginFile) Then Kill(AutoLoginFile)
+        If cbAutoLogin.Checked And PwdIsOk Then PutFileBinary(AutoLoginFile, clsCrypto.EncryptAES(TextString2ByteArray(typedinPwd, CodePages.UTF8), TextString2ByteArray(SerialHash, CodePages.UTF8), 256), True)
         Me.Close()
     End Sub
 
