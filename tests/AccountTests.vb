@@ -104,6 +104,54 @@ Public Class AccountTests
         Assert.Equal(key, aesKey)
     End Sub
 
+    <Fact>
+    Public Sub BackupOnCloseHoldsTheSavedResults()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.CalibrationToolStripMenuItem.PerformClick()
+        Dim backups As String = EigeneDateienPfad & "backups"
+        CreateDir(backups)
+        WriteToIniFile(iniFile, "System", "BackupPath", backups)
+        f.RTB1.Text = "kept"
+        Assert.True(SaveFile(f, , , , , Environment.UserDomainName, True))
+        Dim result As String = GetSubFiles(MyDocFolder, "*.akf", 0, False)(0)
+        forcePrgEnd = False     ' as the program starts; CloseMainForm of earlier tests left it set
+        Answer(Reply(DialogResult.Yes))
+        f.Close()
+        WindowsApplication1.My.MyProject.Forms.Form1 = Nothing
+        Dim zips() As String = GetSubFiles(backups, "LANLETRA-Backup_DATA_*.zip", 0, False)
+        Assert.Single(zips)
+        Assert.True(getFilesFromArchiv(zips(0), backups & "/out", Nothing, Nothing, True))
+        Assert.Equal(GetFileBinary(result), GetFileBinary(backups & "/out/" & GetFileName(result)))
+        f = MainForm()
+        Assert.True(f.CalibrationToolStripMenuItem.Checked)
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub SearchSelectsTheFoundEntryOrSaysNotFound()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        Dim hit As TreeNode = f.TreeView1.Nodes.Add("2024-05-01 right eye")
+        f.TreeView1.Nodes.Add("2024-05-02 left eye")
+        Dim shown As String = "none"
+        Answer(Sub(d)
+                   d.Controls.OfType(Of TextBox).First().Text = "right"
+                   d.Controls.OfType(Of Button).First(Function(b) b.DialogResult = DialogResult.OK Or b.Text = "OK").PerformClick()
+               End Sub)
+        Raise(f, "OnKeyUp", New KeyEventArgs(Keys.F Or Keys.Control))
+        Assert.Same(hit, f.TreeView1.SelectedNode)
+        f.Text2.Text = "cataract"
+        searchStr = ""
+        Answer(Sub(d)
+                   shown = d.Controls.OfType(Of Label).Select(Function(l) l.Text).FirstOrDefault()
+                   d.DialogResult = DialogResult.OK
+               End Sub)
+        Raise(f, "OnKeyUp", New KeyEventArgs(Keys.F3))
+        Assert.Equal("""cataract""" & vbLf & St(12), shown)
+        CloseMainForm()
+    End Sub
+
     '''<summary>loginUser, with any login dialog it shows cancelled: True only when it needed none.</summary>
     Private Function LoginWithoutDialog() As Boolean
         Using t As New Timer With {.Interval = 100}
