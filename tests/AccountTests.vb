@@ -115,7 +115,6 @@ Public Class AccountTests
         f.RTB1.Text = "kept"
         Assert.True(SaveFile(f, , , , , Environment.UserDomainName, True))
         Dim result As String = GetSubFiles(MyDocFolder, "*.akf", 0, False)(0)
-        forcePrgEnd = False     ' as the program starts; CloseMainForm of earlier tests left it set
         Answer(Reply(DialogResult.Yes))
         f.Close()
         WindowsApplication1.My.MyProject.Forms.Form1 = Nothing

@@ -67,7 +67,6 @@ Public Class FileTests
     <Fact>
     Public Sub FlickerCyclesThroughTheSavedDaysAndStopsOnToday()
         StartFresh()
-        flickerMax = 4 : ReDim flickerFina(flickerMax - 1) ' as at program start
         Dim f As Form1 = MainForm()
         For Each d As Date In {#11/29/2025#, #11/30/2025#, #12/1/2025#}
             SaveAsDay(f, d.ToString("yyyy-MM-dd"), d)
@@ -91,7 +90,6 @@ Public Class FileTests
     <Fact>
     Public Sub FlickerNeedsTwoResults()
         StartFresh()
-        flickerMax = 4 : ReDim flickerFina(flickerMax - 1)
         Dim f As Form1 = MainForm()
         Dim shown As String = ""
         Answer(Sub(d)

@@ -22,9 +22,9 @@ Public Class PrintTests
         Next
         ' The grid view shows no lines while no direction is ticked, the scotoma view shows
         ' them all; the left eye is inverted.
-        Assert.NotEqual(GridRow(pages(0)), GridRow(pages(2)))
-        Assert.NotEqual(GridRow(pages(1)), GridRow(pages(3)))
-        Assert.NotEqual(GridRow(pages(0)), GridRow(pages(1)))
+        Assert.NotEqual(GridBand(pages(0)), GridBand(pages(2)))
+        Assert.NotEqual(GridBand(pages(1)), GridBand(pages(3)))
+        Assert.NotEqual(GridBand(pages(0)), GridBand(pages(1)))
         Assert.True(f.LA.Checked)
         Assert.False(f.CheckBox1.Checked Or f.cbHori.Checked Or f.cbVert.Checked)
         Assert.True(f.CheckBox2.Checked)
@@ -74,7 +74,6 @@ Public Class PrintTests
     Public Sub CloseWithoutChangesAsksToQuit()
         StartFresh()
         Dim f As Form1 = MainForm()
-        forcePrgEnd = False
         Dim asked As String = ""
         Answer(Sub(d)
                    asked = d.Controls.OfType(Of Label).First().Text
@@ -94,7 +93,6 @@ Public Class PrintTests
         For Each answ As DialogResult In {DialogResult.Cancel, DialogResult.No, DialogResult.Yes}
             StartFresh()
             Dim f As Form1 = MainForm()
-            forcePrgEnd = False
             Raise(f.CheckBox2, "OnClick", EventArgs.Empty)
             Dim asked As String = ""
             Answer(Sub(d)
@@ -182,8 +180,9 @@ Public Class PrintTests
         Return a
     End Function
 
-    ''' <summary>One row of pixels across the middle of the printed grid.</summary>
-    Private Function GridRow(page As Bitmap) As String
-        Return String.Join(",", Enumerable.Range(0, page.Width).Select(Function(x) page.GetPixel(x, page.Height \ 3).ToArgb))
+    ''' <summary>Rows of pixels across the upper half of the page, where the printed grid is.</summary>
+    Private Function GridBand(page As Bitmap) As String
+        Dim rows = Enumerable.Range(1, 40).Select(Function(k) page.Height * k \ 80)
+        Return String.Join(",", rows.SelectMany(Function(y) Enumerable.Range(0, page.Width).Select(Function(x) page.GetPixel(x, y).ToArgb)))
     End Function
 End Class

@@ -14,6 +14,8 @@ Public Module TestEnv
     ''' (with the ini's ServerURL pointing at the server stand-in when asked).</summary>
     Public Sub StartFresh(Optional withServer As Boolean = False)
         If Application.OpenForms.OfType(Of Form1).Any() Then CloseMainForm()
+        pending.Clear() ' answers a failed test left unused
+        GetType(ModLANLETRA).TypeInitializer.Invoke(Nothing, Nothing) ' the program's globals as at its start
         EigeneDateienPfad = Path.Combine(Path.GetTempPath(), "lanletra-" & Guid.NewGuid.ToString("N")) & "/"
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("SOFTWARE\mellano", False)
         If withServer Then WriteToIniFile(EigeneDateienPfad & "LANLETRA-Dateien/LANLETRA-User.ini", "System", "ServerURL", ServerUrl())
@@ -27,7 +29,9 @@ Public Module TestEnv
         ReadIniValues()
         Dim f As Form1 = WindowsApplication1.My.MyProject.Forms.Form1
         f.Show()
-        Application.DoEvents()
+        For i As Integer = 1 To 10 ' Mono sizes the new window a moment later
+            Application.DoEvents() : Threading.Thread.Sleep(20)
+        Next
         Return f
     End Function
 
@@ -40,7 +44,7 @@ Public Module TestEnv
         If server <> "" Then Return server
         Dim port As Integer = FreePort()
         Dim bin As String = AppDomain.CurrentDomain.BaseDirectory
-        ServerData = Path.Combine(Path.GetTempPath(), "lanletra-www-" & port)
+        ServerData = Path.Combine(Path.GetTempPath(), "lanletra-www-" & Guid.NewGuid.ToString("N"))
         FileIO.FileSystem.CopyDirectory(Path.Combine(bin, "..", "..", "..", "..", "stubs", "server", "www"), ServerData, True)
         Dim t As New Threading.Thread(Sub() AppDomain.CurrentDomain.ExecuteAssembly(Path.Combine(bin, "StandInServer.exe"), {CStr(port), ServerData}))
         t.IsBackground = True
