@@ -320,7 +320,7 @@ Err_:       WriteLog("Form1.PrintDocument1_PrintPage: " & Err.Description, logmo
                             .PrinterSettings.PrinterName = SelPrinter
                         End If
                         .DocumentName = Erlaubt(Me.Text, " abcdefghijklmnopqrstuvwxyzABCDEFHGIJKLMNOPQRSTUVWXYZ1234567890,;.-_+)(äöüÄÖÜ\&[]~", "", False)
-                        .Print()
+                        If Type.GetType("Mono.Runtime") Is Nothing OrElse TypeOf .PrintController Is Printing.PreviewPrintController Then .Print() Else printAsPictures()
                     End With
                 Else
                     MsgBox_(mellanoFont, """" & SelPrinter & """" & vbLf & St(330), Me, MessageBoxButtons.OK, " ", MessageBoxIcon.Asterisk) ' no valid printer available
@@ -331,6 +331,24 @@ Err_:       WriteLog("Form1.PrintDocument1_PrintPage: " & Err.Description, logmo
 
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' Mono's printing places text too far from the page origin, so under Mono the pages are drawn
+    ''' as the print preview draws them and go to the printer as pictures.
+    ''' </summary>
+    Private Sub printAsPictures()
+        Dim preview As New Printing.PreviewPrintController, n As Integer = 0
+        Dim controller As Printing.PrintController = PrintDocument1.PrintController
+        PrintDocument1.PrintController = preview : PrintDocument1.Print() : PrintDocument1.PrintController = controller
+        Dim pages() As Printing.PreviewPageInfo = preview.GetPreviewPageInfo()
+        Using doc As New Printing.PrintDocument With {.PrinterSettings = PrintDocument1.PrinterSettings, .DocumentName = PrintDocument1.DocumentName}
+            AddHandler doc.PrintPage, Sub(s, ev)
+                                          ev.Graphics.DrawImage(pages(n).Image, ev.PageBounds)
+                                          n += 1 : ev.HasMorePages = n < pages.Length
+                                      End Sub
+            doc.Print()
+        End Using
     End Sub
 
     Private Sub PicB1_MouseClick(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles PicB1.MouseClick
