@@ -265,7 +265,7 @@ ErrorHandler:
         AutoLoginToolStripMenuItem.Checked = Not AutoLoginToolStripMenuItem.Checked
         If AutoLoginToolStripMenuItem.Checked Then
             WriteToIniFile(iniFile, "System", "AutoLogin", "True", 3L, False, "", 0)
-            PutFileBinary(AutoLoginFile, clsCrypto.EncryptAES(TextString2ByteArray(strAesKey, CodePages.UTF8), TextString2ByteArray(SerialHash, CodePages.UTF8), 256), True)
+            SaveAutoLogin(strAesKey)
         Else
             ' Turning auto-login off also deletes the encrypted auto-login file.
             WriteToIniFile(iniFile, "System", "AutoLogin", "False", 3L, False, "", 0) : Kill_(AutoLoginFile, 3)

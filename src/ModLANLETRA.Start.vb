@@ -57,6 +57,11 @@ Partial Module ModLANLETRA
         right2left = False
     End Sub
 
+    ''' <summary>Stores the password for auto-login, encrypted with SerialHash as loginUser reads it.</summary>
+    Public Sub SaveAutoLogin(pwd As String)
+        PutFileBinary(AutoLoginFile, clsCrypto.EncryptAES(TextString2ByteArray(pwd, CodePages.UTF8), TextString2ByteArray(SerialHash, CodePages.UTF8), 256), True)
+    End Sub
+
     ''' <summary>
     ''' Login before the main window. First run (no password hash or no key store): the user sets
     ''' a password, its hash goes where frmLogin's login mode reads it and a new data key is stored

@@ -129,7 +129,7 @@ Public Class frmLogin
 
         WriteToIniFile(iniFile, "System", "AutoLogin", cbAutoLogin.Checked, 3, False, "", 0)
         If cbAutoLogin.CheckState = CheckState.Unchecked And FileEx(AutoLoginFile) Then Kill(AutoLoginFile)
-        If cbAutoLogin.Checked And PwdIsOk Then PutFileBinary(AutoLoginFile, clsCrypto.EncryptAES(TextString2ByteArray(typedinPwd, CodePages.UTF8), TextString2ByteArray(SerialHash, CodePages.UTF8), 256), True)
+        If cbAutoLogin.Checked And PwdIsOk Then SaveAutoLogin(typedinPwd)
         Me.Close()
     End Sub
 
