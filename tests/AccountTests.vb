@@ -61,10 +61,7 @@ Public Class AccountTests
         f.AutoLoginToolStripMenuItem.PerformClick()
         Dim shown As String = ""
         Answer(Changed("not mine", "other"),
-               Sub(d)
-                   shown = d.Controls.OfType(Of Label).Select(Function(l) l.Text).FirstOrDefault()
-                   d.DialogResult = DialogResult.OK
-               End Sub)
+               Sub(d) shown = Said(d))
         f.ChgPasswordToolStripMenuItem.PerformClick()
         Assert.Equal(St(103), shown)
         Assert.Equal(tresor, GetFileBinary(MyAESTresor))
@@ -142,10 +139,7 @@ Public Class AccountTests
         Assert.Same(hit, f.TreeView1.SelectedNode)
         f.Text2.Text = "cataract"
         searchStr = ""
-        Answer(Sub(d)
-                   shown = d.Controls.OfType(Of Label).Select(Function(l) l.Text).FirstOrDefault()
-                   d.DialogResult = DialogResult.OK
-               End Sub)
+        Answer(Sub(d) shown = Said(d))
         Raise(f, "OnKeyUp", New KeyEventArgs(Keys.F3))
         Assert.Equal("""cataract""" & vbLf & St(12), shown)
         CloseMainForm()

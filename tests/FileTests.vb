@@ -41,10 +41,7 @@ Public Class FileTests
         aesKey = Text.Encoding.UTF8.GetBytes("another key")
         Dim shown As String = ""
         Answer(Choose(GetSubFiles(MyDocFolder, "*.akf", 0, False)(0)),
-               Sub(d)
-                   shown = d.Controls.OfType(Of Label).Select(Function(l) l.Text).FirstOrDefault()
-                   d.DialogResult = DialogResult.OK
-               End Sub)
+               Sub(d) shown = Said(d))
         f.cmdOpen.PerformClick()
         Assert.Equal(St(41), shown)
         f.cbHori.Checked = True
@@ -92,10 +89,7 @@ Public Class FileTests
         StartFresh()
         Dim f As Form1 = MainForm()
         Dim shown As String = ""
-        Answer(Sub(d)
-                   shown = d.Controls.OfType(Of Label).Select(Function(l) l.Text).FirstOrDefault()
-                   d.DialogResult = DialogResult.OK
-               End Sub)
+        Answer(Sub(d) shown = Said(d))
         f.FlickerToolStripMenuItem.PerformClick()
         Assert.Equal(St(338), shown)
         Assert.False(f.TimerFlicker.Enabled)

@@ -93,10 +93,7 @@ Public Class GridTests
         Dim f As Form1 = MainForm()
         Dim shown As String = ""
         f.EMail1.Text = "no address"
-        Answer(Sub(d)
-                   shown = d.Controls.OfType(Of Label).Select(Function(l) l.Text).FirstOrDefault()
-                   d.DialogResult = DialogResult.OK
-               End Sub)
+        Answer(Sub(d) shown = Said(d))
         Raise(f.EMail1, "OnValidated", EventArgs.Empty)
         Assert.Equal(St(175), shown)
         f.EMail1.Text = "me@example.org"

@@ -44,10 +44,7 @@ Public Class PrintTests
         AvailFunct(0) = True
         SelPrinter = "Gone"
         Dim shown As String = ""
-        Answer(Sub(d)
-                   shown = d.Controls.OfType(Of Label).First().Text
-                   d.DialogResult = DialogResult.OK
-               End Sub)
+        Answer(Sub(d) shown = Said(d))
         Raise(f, "OnKeyUp", New KeyEventArgs(Keys.P Or Keys.Control))
         Assert.Contains(St(330), shown)
         Assert.Empty(preview.GetPreviewPageInfo())

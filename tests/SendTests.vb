@@ -92,12 +92,6 @@ Public Class SendTests
         Return e.@en
     End Function
 
-    ''' <summary>The text of a MsgBox_ dialog; closes it with OK.</summary>
-    Private Function Said(d As Form) As String
-        d.DialogResult = DialogResult.OK
-        Return d.Controls.OfType(Of Label).First().Text
-    End Function
-
     ''' <summary>The doctor's side of a bundle: the one-time key unwrapped with the private key
     ''' (as GetPatNameFromMeasurement reads it) becomes aesKey; returns the measurement part as an .akf.</summary>
     Private Function Unwrapped(bundle As String) As String

@@ -90,6 +90,12 @@ Public Module TestEnv
         Return Sub(f) f.DialogResult = result
     End Function
 
+    ''' <summary>The text of a MsgBox_ dialog; closes it with OK.</summary>
+    Public Function Said(d As Form) As String
+        d.DialogResult = DialogResult.OK
+        Return d.Controls.OfType(Of Label).First().Text
+    End Function
+
     '''<summary>An answer that types a password into frmLogin and presses OK.</summary>
     Public Function Typed(pwd As String) As Action(Of Form)
         Return Sub(f)
