@@ -145,9 +145,8 @@ Public Class frmDiary
                             tb(lby).Left = lbl(lby).Left + lbl(lby).Width + 10
                             tb(lby).Height = 25
                             tb(lby).Width = gp(tby).Width - lbl(lby).Width - lbl(lby).Left - 20
-                            ' The group box grows with each row. For example, the first row gives
-                            ' (0 + 2) * 30 = 60.
-                            gp(tby).Height = (lby - pos + 2) * (tb(lby).Height + 5)
+                            ' The group box grows with each row to 10 px below its text box.
+                            gp(tby).Height = tb(lby).Top + tb(lby).Height + 10
                             lby += 1
                             ' lbl and tb are resized together so a label and its box always share
                             ' an index.
@@ -245,11 +244,12 @@ Public Class frmDiary
         Dim dniStr As String
         Dim curDateTime As Date
         curDateTime = DateTimePicker1.Value
-        dniStr = curDateTime.ToShortDateString
+        dniStr = curDateTime.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
 
-        ' The file name comes from the short date, so it follows the current culture's date
-        ' format.
+        ' The file name is the date as yyyy-MM-dd, the same in every culture and valid on every
+        ' system.
         curStr = MyDocFolder & "Diary\" & dniStr
+        CreateDir(MyDocFolder & "Diary\")
 
 
         For Each ctrl In Me.Controls
@@ -259,17 +259,17 @@ Public Class frmDiary
             If ctrl.HasChildren Then
                 ContentAr = GetControlsContent(ctrl)
                 For j = LBound(ContentAr) To UBound(ContentAr)
-                    If cvtNothingStr(ContentAr(j)).Length > 0 Then
-
+                    ' Kept are "label;value" pairs with a value and ticked list items.
+                    Dim pair() As String = Split(cvtNothingStr(ContentAr(j)), dataDelim, 2)
+                    If UBound(pair) = 1 AndAlso pair(1) <> "false" AndAlso pair(1).Any(AddressOf Char.IsLetterOrDigit) Then
+                        PutTextFile(curStr, ContentAr(j) & vbCrLf, True)
                     End If
 
                 Next
             End If
 
         Next
-        For j = LBound(tb) To UBound(tb)
-            Dim tst As MaskedTextBox = tb(j)
-        Next
+        Me.Close()
     End Sub
 
     Private Sub btnCancel_click(sender As Object, e As EventArgs) Handles btnCancel.Click

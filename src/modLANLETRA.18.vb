@@ -269,7 +269,7 @@ Partial Module ModLANLETRA
                 ix += 1
             End While
 
-            If ix < UBound(ctrlcontent) Then
+            If ctrlcontent(ix) Is Nothing Then
                 ReDim Preserve ctrlcontent(ix - 1)
             End If
         End Try

@@ -77,6 +77,22 @@ Public Class SendTests
         CloseMainForm()
     End Sub
 
+    <Fact>
+    Public Sub DiaryOkWritesTheDaysEntriesAndCloses()
+        StartFresh(True)
+        Dim f As Form1 = MainForm()
+        f.ToolStripMenuItem5.PerformClick()
+        Dim d As frmDiary = Application.OpenForms.OfType(Of frmDiary).Single()
+        Assert.True(d.tb(4).Top + d.tb(4).Height < d.gp(0).Height) ' the fifth field of the Day tab
+        d.DateTimePicker1.Value = New Date(2024, 3, 9)
+        d.tb(0).Text = "075" : d.tb(4).Text = "fine" : d.tb(5).Text = "a cat"
+        d.lb(0).Items.Cast(Of ListViewItem).Single(Function(i) i.Text = "Glare").Checked = True
+        d.btnOK.PerformClick()
+        Assert.False(d.Visible)
+        Assert.Equal({"Sleep (hours);07.5", "Remark;fine", "Glare;true", "What the picture shows;a cat"}, File.ReadAllLines(MyDocFolder & "Diary\2024-03-09"))
+        CloseMainForm()
+    End Sub
+
     Private Function Shown(c As Control) As String
         If TypeOf c Is MaskedTextBox Then Return "field " & CType(c, MaskedTextBox).Mask
         If TypeOf c Is ListView Then Return "list " & String.Join("|", CType(c, ListView).Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
