@@ -68,8 +68,10 @@ Public Module BasicFunc
     Public MyDeli As String = ChrW(&HFFFA)
     Public codepg As CodePages = CodePages.UTF8
     Public TempDir As String = ""
-    ''' <summary>OS version as major * 100000 + minor * 10000 + build (6.2.9200 gives 629200).</summary>
-    Public lWinOs As Long = Environment.OSVersion.Version.Major * 100000L + Environment.OSVersion.Version.Minor * 10000L + Math.Max(Environment.OSVersion.Version.Build, 0)
+    ''' <summary>Windows version as major * 100000 + minor * 10000 + build (6.2.9200 gives 629200). Off
+    ''' Windows it is 0: there the wheel goes to the focused control, as before Windows 10, and the form
+    ''' hands it on to the grid (lWinOSThres).</summary>
+    Public lWinOs As Long = If(Environment.OSVersion.Platform <> PlatformID.Win32NT, 0, Environment.OSVersion.Version.Major * 100000L + Environment.OSVersion.Version.Minor * 10000L + Math.Max(Environment.OSVersion.Version.Build, 0))
     Public EigeneDateienPfad As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) & Path.DirectorySeparatorChar
     Public right2left As Boolean = False
     Public CurrLanguage As String = ""

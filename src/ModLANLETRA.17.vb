@@ -55,9 +55,10 @@ Partial Module ModLANLETRA
                 Exit Sub
             End If
 
-            ' With vertical lines only and lWinOs under the threshold, x is shifted by half a
-            ' field width, e.g. AFeldBreite 20 adds 10 pixels.
-            If lWinOs < lWinOSThres And frm.cbVert.Checked Then
+            ' With vertical lines only and a Windows below the threshold, x is shifted by half a
+            ' field width, e.g. AFeldBreite 20 adds 10 pixels. Off Windows (lWinOs 0) the click
+            ' point stays, so the nearest vertical line is the one bent.
+            If lWinOs > 0 And lWinOs < lWinOSThres And frm.cbVert.Checked Then
                 xPix = e.X + (AFeldBreite / 2)
             Else
                 xPix = e.X
@@ -133,7 +134,7 @@ Partial Module ModLANLETRA
                             If dd Then c = 1 Else c = -1
                         End If
                         WriteLog("MouseClick chgVal: " & c, 999, 0, 0, True)
-                        ChgAmslerFeldWerte(frm, c, mausy - 1, mausx - 1, 1, 0, 0, False)
+                        ChgAmslerFeldWerte(frm, c, mausy, mausx - 1, 1, 0, 0, False)
                     End If
                     If (frm.cbHori.Checked = True And frm.cbVert.Checked = False) _
                       Or allowDoubleMode Then  'DRAW HORIZONTAL LINE

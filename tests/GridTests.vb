@@ -5,6 +5,11 @@ Friend Module GridActions
             Raise(f.PicB1, ev, New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
         Next
     End Sub
+
+    '''<summary>A wheel turn over the grid point (x, y) as Mono delivers it: to the form, in its coordinates.</summary>
+    Sub WheelAt(f As Form1, x As Integer, y As Integer, delta As Integer)
+        Raise(f, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, x + f.PicB1.Left, y + f.PicB1.Top, delta))
+    End Sub
 End Module
 
 Public Class GridTests
@@ -31,6 +36,34 @@ Public Class GridTests
         Assert.NotEqual(before.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
         Assert.True(HasChanged)
         Assert.True(f.cmdSave.Enabled)
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub VerticalClickBendsTheVerticalLineUnderThePointer()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.cbVert.Checked = True
+        Dim before As Point(,,) = CType(AmslerBezierFeldV.Clone(), Point(,,))
+        ClickAt(f, AmslerBezierFeldV(4, 2, 1).X + 3, AmslerBezierFeldV(4, 2, 1).Y + 3)
+        Assert.NotEqual(before(4, 2, 1), AmslerBezierFeldV(4, 2, 1))
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub StartWithTodaysResultIsLaidOutLikeAFirstStart()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.cbHori.Checked = True
+        ClickAt(f, AmslerBezierFeldH(3, 2, 1).X, AmslerBezierFeldH(3, 2, 1).Y + 4)
+        f.cmdSave.PerformClick()
+        Dim bent As Point = AmslerBezierFeldH(3, 2, 1)
+        CloseMainForm()
+        f = MainForm()
+        Assert.Equal(bent, AmslerBezierFeldH(3, 2, 1))
+        Assert.Equal(AFeldDim + 1, f.PicB1.Width)
+        Assert.True(f.cmdSave.Left > f.PicB1.Right And f.lblValues.Top > f.PicB1.Bottom And f.lblInfo1.Top > f.PicB1.Bottom)
+        Assert.True(f.RA.Left >= f.LA.Right) ' both eye buttons readable
         CloseMainForm()
     End Sub
 
@@ -119,7 +152,7 @@ Public Class GridInputTests
         Dim values As String = f.lblValues.Text
         Dim before As Point(,,) = CType(AmslerBezierFeldH.Clone(), Point(,,))
         Dim p As Point = AmslerBezierFeldH(3, 2, 1)
-        Raise(f.PicB1, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, p.X, p.Y + 4, 120))
+        WheelAt(f, p.X, p.Y + 4, 120)
         Assert.NotEqual(before.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
         Assert.NotEqual(values, f.lblValues.Text)
         Assert.True(f.cmdSave.Enabled)
@@ -173,7 +206,7 @@ Public Class GridInputTests
         ClickAt(f, 120, 130)
         Assert.Equal(120, scotoma_Meta(scotomaCur_Meta, 0), 2)
         Assert.Equal(130, scotoma_Meta(scotomaCur_Meta, 1), 2)
-        Raise(f.PicB1, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 220, 130, 120))
+        WheelAt(f, 220, 130, 120)
         Assert.True(scotoma_Meta(scotomaCur_Meta, 2) > 100)
         CloseMainForm()
     End Sub
