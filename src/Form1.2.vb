@@ -529,6 +529,7 @@ err_:       WriteLog("Form1.ChangePwd", 5, Err.Number, 0, True)
         LastEditLine = 0
         LastEditLineH = 0
         LastEditLineV = 0
+        notChangeable = False ' a new exam is the user's own and editable
         MinLineAbstand = ReadFromIniFile(iniFile, "View", "MinLineDist", "0.8", IniRetVal.ZahlDouble, "", 0)
         ' Example: a height of 1080 gives Int(9.72) * 100 = 900, plus the status strip height.
         AFeldDim = Int(WorkScreenHeight * 0.9 / 100) * 100 + StatusStrip1.Height

@@ -289,7 +289,7 @@ ErrorHandler:
             UserDateiname = MyDocFolder & "LANLETRA_" & CStr(Now.Year) & "-" & Format(Now.Month, "00") & "-" & Format(Now.Day, "00") & ".akf"
         End If
 
-        If AutoSave Then SaveFile(Me, "", "", True, False, Environment.UserDomainName.ToString(), True, "", False)
+        If AutoSave And HasChanged Then SaveFile(Me, "", "", True, False, Environment.UserDomainName.ToString(), True, "", False)
 
         cmdSave.Enabled = HasChanged : If HasChanged Then cmdSave.Text = St(58) Else cmdSave.Text = ""
 

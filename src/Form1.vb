@@ -166,10 +166,10 @@ Partial Public Class Form1
                     If aPath.Length = 0 Or Not FolderEx(GetPath(aPath)) Then aPath = getFolder(, St(152))
                     If aPath.Length > 0 Then backItUp(Me, aPath)
                 End If
+                Abbruch = True
+                escKey = True
+                Pause(1000)
             End If
-            Abbruch = True
-            escKey = True
-            Pause(1000)
         End If
         Exit Sub
 

@@ -9,8 +9,8 @@ Partial Module ModLANLETRA
     ''' </summary>
     Public Function SaveFile(ByRef frm As Form1, Optional ByVal cmbPatText As String = "", Optional ByVal FiNaNoDialog As String = "", Optional ByVal KillExistFile As Boolean = True, Optional ByVal bUpdateTreeView As Boolean = False, Optional ByVal PatientenName As String = "", Optional ByVal ArrayCopy As Boolean = True, Optional ByVal FileDate As String = "", Optional ByVal otherkeyword As Boolean = False) As Boolean
         ' Returns False without changing anything while another save, a load or scotoma drawing is
-        ' running.
-        If (saveActive) Or (loadActive) Or (bDrawScotom) Then Return False
+        ' running, or when an earlier result is shown (notChangeable) and today's file would be written.
+        If (saveActive) Or (loadActive) Or (bDrawScotom) Or (notChangeable And FiNaNoDialog.Length = 0) Then Return False
         ' Calibration reports success but writes nothing.
         If CalibrationMode Then Return True
         ' Every exit after this point must reset saveActive, or later calls stop at the guard

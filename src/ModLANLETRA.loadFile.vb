@@ -107,11 +107,18 @@ Partial Module ModLANLETRA
             RTBTxtChanged = False
             frm.cmbPatient.Text = patName
             If rtf.Length > 0 Then frm.RTB1.Rtf = rtf Else frm.RTB1.Text = ""
+            ' Mono reads the closing \par as one more line break, and its Rtf setter raises no
+            ' TextChanged, so the breaks are cut and the remark's colour is set here.
+            Dim breaks As Integer = frm.RTB1.TextLength - frm.RTB1.Text.TrimEnd(ControlChars.Lf).Length
+            frm.RTB1.Select(frm.RTB1.TextLength - breaks, breaks) : frm.RTB1.SelectedText = ""
+            frm.RTB1.ForeColor = colText
             If frm.RTB1.Text.Length = 0 Then frm.RTB1.Text = St(25)
             RTBTxtChanged = True
             exDate = CStr(File.GetLastWriteTime(FiNa).Date)
             ModLANLETRA.FiNa = FiNa
             LastLoadFiNa = FiNa
+            ' Only today's own file stays editable and is saved again; an earlier one is shown as it is.
+            notChangeable = String.Compare(GetFileName(FiNa), GetFileName(UserDateiname), True) <> 0
             frm.Text = MyShortTitle & MinusDelim & GetFileName(FiNa, False, "\", False, 0)
             CalculateAmsler(frm, AmslerBezierFeldHlA, AmslerBezierFeldVlA, scotomaLA, scotomaLA_Meta, frm.TreeView1, False, False, 1)
             CalculateAmsler(frm, AmslerBezierFeldHrA, AmslerBezierFeldVrA, scotomaRA, scotomaRA_Meta, frm.TreeView1, False, False, 2)

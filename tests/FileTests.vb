@@ -85,6 +85,60 @@ Public Class FileTests
     End Sub
 
     <Fact>
+    Public Sub AnEarlierResultIsShownAndPrintedButNeverSavedOverToday()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        SaveAsDay(f, "earlier", #12/1/2025#)
+        f.cbHori.Checked = True
+        Dim p As Point = AmslerBezierFeldH(3, 2, 1)
+        ClickAt(f, p.X, p.Y + 4)
+        f.cmdSave.PerformClick()
+        Dim todays() As Byte = File.ReadAllBytes(UserDateiname)
+        Answer(Choose(MyDocFolder & Environment.UserDomainName & "_2025-12-01.akf"))
+        f.cmdOpen.PerformClick()
+        Assert.Equal("earlier", f.RTB1.Text)
+        Dim preview As New Printing.PreviewPrintController
+        f.PrintDocument1.PrintController = preview
+        f.cmdPrint.PerformClick()
+        Assert.Equal(4, preview.GetPreviewPageInfo().Length)
+        Assert.Equal(todays, File.ReadAllBytes(UserDateiname))
+        Dim shown As Point(,,) = CType(AmslerBezierFeldH.Clone(), Point(,,))
+        ClickAt(f, p.X, p.Y + 4)
+        Assert.Equal(shown.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
+        f.NewExamToolStripMenuItem.PerformClick()
+        ClickAt(f, p.X, p.Y + 4)
+        Assert.NotEqual(shown.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
+        CloseMainForm()
+        File.Delete(UserDateiname) ' a restart with only the earlier result: a fresh, editable grid
+        f = MainForm()
+        f.cbHori.Checked = True
+        shown = CType(AmslerBezierFeldH.Clone(), Point(,,))
+        ClickAt(f, p.X, p.Y + 4)
+        Assert.NotEqual(shown.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub WithAutoSaveARestartKeepsTodaysMarksAndTheRemarkAsTyped()
+        StartFresh()
+        WriteToIniFile(iniFile, "System", "AutoSave", "True")
+        Dim f As Form1 = MainForm()
+        f.cbHori.Checked = True
+        ClickAt(f, AmslerBezierFeldH(3, 2, 1).X, AmslerBezierFeldH(3, 2, 1).Y + 4)
+        Dim bent As Point = AmslerBezierFeldH(3, 2, 1)
+        f.RTB1.Text = "blurred corner"
+        For cycle As Integer = 1 To 2 ' each close saves, each start opens
+            CloseMainForm()
+            f = MainForm()
+            Assert.Equal(bent, AmslerBezierFeldH(3, 2, 1))
+            Assert.Equal("blurred corner", f.RTB1.Text)
+            f.RTB1.SelectAll()
+            Assert.Equal(Color.Black, f.RTB1.SelectionColor)
+        Next
+        CloseMainForm()
+    End Sub
+
+    <Fact>
     Public Sub FlickerNeedsTwoResults()
         StartFresh()
         Dim f As Form1 = MainForm()

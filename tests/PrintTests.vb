@@ -71,6 +71,7 @@ Public Class PrintTests
     Public Sub CloseWithoutChangesAsksToQuit()
         StartFresh()
         Dim f As Form1 = MainForm()
+        Dim grid As String = GridBand(PrintedPages(f)(2))
         Dim asked As String = ""
         Answer(Sub(d)
                    asked = d.Controls.OfType(Of Label).First().Text
@@ -79,6 +80,7 @@ Public Class PrintTests
         f.Close()
         Assert.Equal(St(28), asked)
         Assert.True(f.Visible)
+        Assert.Equal(grid, GridBand(PrintedPages(f)(2))) ' the grid is still drawn after the cancelled close
         Answer(Reply(DialogResult.Yes))
         f.Close()
         Assert.True(f.IsDisposed)
@@ -140,6 +142,14 @@ Public Class PrintTests
         Assert.Equal(4, preview.GetPreviewPageInfo().Length)
         Finish(f)
     End Sub
+
+    ''' <summary>The pages that Print gives, drawn by a print preview.</summary>
+    Private Function PrintedPages(f As Form1) As Bitmap()
+        Dim preview As New PreviewPrintController
+        f.PrintDocument1.PrintController = preview
+        f.cmdPrint.PerformClick()
+        Return preview.GetPreviewPageInfo().Select(Function(p) CType(p.Image, Bitmap)).ToArray()
+    End Function
 
     ''' <summary>Closes the main window unless the test has closed it already.</summary>
     Private Sub Finish(f As Form1)
