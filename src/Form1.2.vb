@@ -44,8 +44,8 @@ Partial Public Class Form1
         tInsFont = New StringFormat
 
         ' When the data has changed, the exam date is reset to today. Otherwise an existing
-        ' date is kept.
-        If HasChanged Then
+        ' date is kept, and always for an earlier result shown for viewing (notChangeable).
+        If HasChanged And Not notChangeable Then
             exDate = ""
         End If
         If exDate = "" Then exDate = Date.Today

@@ -97,10 +97,12 @@ Public Class FileTests
         Answer(Choose(MyDocFolder & Environment.UserDomainName & "_2025-12-01.akf"))
         f.cmdOpen.PerformClick()
         Assert.Equal("earlier", f.RTB1.Text)
+        Raise(f.CheckBox2, "OnClick", EventArgs.Empty) ' inverting the colours counts as a change
         Dim preview As New Printing.PreviewPrintController
         f.PrintDocument1.PrintController = preview
         f.cmdPrint.PerformClick()
         Assert.Equal(4, preview.GetPreviewPageInfo().Length)
+        Assert.Equal(#12/1/2025#, CDate(exDate)) ' printed with its own date
         Assert.Equal(todays, File.ReadAllBytes(UserDateiname))
         Dim shown As Point(,,) = CType(AmslerBezierFeldH.Clone(), Point(,,))
         ClickAt(f, p.X, p.Y + 4)
