@@ -223,8 +223,8 @@ Err_handler:
         If Top + Height > Screen.PrimaryScreen.Bounds.Height Then Top = 0 ' Mono applies the new height only later
         Form1_SetLanguage()
         ' Laid out again for the captions and for the grid size of a loaded result; the info label
-        ' follows the values below the grid.
-        Form1Resize() : lblInfo1.Top = lblValues.Top + 20
+        ' follows the values below the grid, as on their resize.
+        Form1Resize() : Label1_Resize(lblValues, EventArgs.Empty)
         DrMailAddress = cvtNothingStr(ReadFromIniFile(iniFile, "System", "DrMail", "", IniRetVal.eMailString))
         EMail1.Text = MyMailAddress : EMail1_LostFocus(sender, e)
         EMail2.Text = DrMailAddress : EMail2_LostFocus(sender, e)
