@@ -403,6 +403,10 @@ Err_:       WriteLog("Form1.PicB1_MouseWheel", logmode, Err.Number, 0, True)
 
     End Sub
 
+    Private Sub PicB1_KeyUp(sender As Object, e As KeyEventArgs) Handles PicB1.KeyUp
+        Form1_KeyUp(sender, e)
+    End Sub
+
     Private Sub PicB1_Paint(sender As System.Object, e As System.Windows.Forms.PaintEventArgs) Handles PicB1.Paint
         mygraphics = Nothing
         ' The screen Graphics only supplies the resolution for the new bitmap. After that,

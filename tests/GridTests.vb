@@ -164,13 +164,15 @@ Public Class GridInputTests
         StartFresh()
         Dim f As Form1 = MainForm()
         f.cbHori.Checked = True
-        Dim before As Point(,,) = CType(AmslerBezierFeldH.Clone(), Point(,,))
         Dim p As Point = AmslerBezierFeldH(3, 2, 1)
+        WheelAt(f, p.X, p.Y + 4, 120)
+        Dim focused As Control = f.ActiveControl
+        Dim before As Point(,,) = CType(AmslerBezierFeldH.Clone(), Point(,,))
         Cursor.Position = New Point(f.Left + f.PicB1.Left + p.X, f.Top + f.PicB1.Top + p.Y + 4)
-        Raise(f.cmdNull, "OnKeyUp", New KeyEventArgs(Keys.PageDown))
+        Raise(focused, "OnKeyUp", New KeyEventArgs(Keys.PageDown))
         Assert.NotEqual(before.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
         Dim y As Integer = Cursor.Position.Y
-        Raise(f.cmdNull, "OnKeyUp", New KeyEventArgs(Keys.Down))
+        Raise(focused, "OnKeyUp", New KeyEventArgs(Keys.Down))
         Assert.True(Cursor.Position.Y > y)
         CloseMainForm()
     End Sub
