@@ -105,7 +105,7 @@ Public Class frmLogin
                     pwd = TextString2ByteArray(typedinPwd2, codepg)
                     pwd = CreateSHA256Hash(pwd)
                     passwordHash1 = wrkRegEntry(-2147483647, "SOFTWARE\mellano\" & MyShortTitle, "PasswordHash", 3, ArbeiteMit.Schreiben, ByteArray2TextString(pwd, 1, codepg))
-                    PutTextFile(tmpPwdFile, vbNewLine & typedinPwd & vbNewLine & typedinPwd2, False, 0, False)
+                    PutTextFile(tmpPwdFile, "", False, 0, False)
                 End If
             Else
                 typedinPwd = ""

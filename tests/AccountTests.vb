@@ -32,6 +32,7 @@ Public Class AccountTests
         Assert.True(SaveFile(f, , MyDocFolder & "before.akf", , , Environment.UserDomainName, True))
         Answer(Changed("old secret", "new secret 2"))
         f.ChgPasswordToolStripMenuItem.PerformClick()
+        Assert.DoesNotContain("secret", File.ReadAllText(tmpPwdFile))
         Assert.False(f.AutoLoginToolStripMenuItem.Checked)
         f.RTB1.Text = "after"
         Assert.True(SaveFile(f, , MyDocFolder & "after.akf", , , Environment.UserDomainName, True))
