@@ -216,7 +216,7 @@ Public Class clsCrypto
         Dim signedString As String = ""
         Try
             RSACrypto.FromXmlString(xmlPrivateKey)
-            Dim signedData As Byte() = RSACrypto.SignData(dataToSign, GetType(SHA256))
+            Dim signedData As Byte() = RSACrypto.SignData(dataToSign, "SHA256")
             signedString = Convert.ToBase64String(signedData)
         Catch ex As Exception
             WriteLog("Error in clsCrypto.RSASign: " & ex.Message, logmode, Err.Number, 0, True)
@@ -235,7 +235,7 @@ Public Class clsCrypto
             Dim signature As Byte()
             signature = Convert.FromBase64String(txtSignatur)
             RSA.FromXmlString(xmlPublicKey)
-            Dim res As Boolean = RSA.VerifyData(dataToVerify, GetType(SHA256), signature)
+            Dim res As Boolean = RSA.VerifyData(dataToVerify, "SHA256", signature)
 
             Return res
         Catch ex As Exception
@@ -271,7 +271,7 @@ Public Class clsCrypto
             Next
             If GefundeneTags = False Then
                 addXMLComment(XMLFiNa, "signature:")
-                XMLstr = GetTextFile(XMLFiNa, 8, True, vbCrLf)
+                XMLstr = XMLstr & "<!--signature:-->" & vbCrLf
                 XMLLines = GetTextFile2Array(XMLFiNa, 8)
             End If
             XMLstr = XMLstr.Trim(vbCr)
@@ -326,11 +326,11 @@ Public Class clsCrypto
                     AlleZeile(i) = zeile
                 End If
                 If zeile.Length > 0 Then
-                    org = org & zeile
-                    org = ByteArray2TextString(CreateSHA256Hash(TextString2ByteArray(org, CodePages.UTF8)), 1, CodePages.UTF8)
+                    org = org & zeile & vbCrLf
                 End If
             Next
             ed = Now.Ticks
+            org = ByteArray2TextString(CreateSHA256Hash(TextString2ByteArray(org.Trim(vbCr), CodePages.UTF8)), 1, CodePages.UTF8)
             result = RSASignChk(org, sign, mellanoPubRSAKey)
         Else
             result = False

@@ -94,6 +94,20 @@ Public Class HelpTests
         CloseMainForm()
     End Sub
 
+    <Fact>
+    Public Sub XmlFileSignedHereChecksAsSignedUntilChanged()
+        StartFresh()
+        Dim priv As String = "", xml As String = EigeneDateienPfad & "news.xml"
+        Assert.True(crypt.RSACreateKeyPair(priv, mellanoPubRSAKey))
+        File.WriteAllText(xml, "<?xml version=""1.0""?>" & vbCrLf & "<news>" & vbCrLf & vbCrLf & "</news>" & vbCrLf)
+        Assert.True(clsCrypto.RSASignXMLFile(xml, priv))
+        Assert.True(clsCrypto.IsXMLSigned(xml))
+        Assert.True(clsCrypto.RSASignXMLFile(xml, priv)) ' signed again over its own signature line
+        Assert.True(clsCrypto.IsXMLSigned(xml))
+        File.AppendAllText(xml, "<item/>")
+        Assert.False(clsCrypto.IsXMLSigned(xml))
+    End Sub
+
     '''<summary>The e-mail stand-in (python3-aiosmtpd) on a free port of 127.0.0.1, storing mails in maildir.</summary>
     Private Function StartSmtp(maildir As String, ByRef port As Integer) As Process
         port = FreePort()
