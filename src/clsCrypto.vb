@@ -555,11 +555,14 @@ Public Class clsCrypto
 
                     ' suchen, ob es einen Marker gibt. Das ist der Fall, wenn Bytes aus CryptDeli aufeinander folgen
                     ' es könnte ein '=' sein, das das Ende des Base64-Codes markiert.
+                    ' A marker counts only where the bytes before it are a whole chunk: a whole number of 16-byte
+                    ' AES blocks that decrypts; the cipher bytes themselves can hold the marker's bytes.
 
                     Do While st + pos < fileLen - Len(CryptDeli) + 1
-                        If B2BOld(pos + st) = Asc(Mid(CryptDeli, 1, 1)) And
+                        If st Mod 16 = 0 And B2BOld(pos + st) = Asc(Mid(CryptDeli, 1, 1)) And
                             B2BOld(pos + st + 1) = Asc(Mid(CryptDeli, 2, 1)) And
-                            B2BOld(pos + st + 2) = Asc(Mid(CryptDeli, 3, 1)) Then
+                            B2BOld(pos + st + 2) = Asc(Mid(CryptDeli, 3, 1)) AndAlso
+                            DecryptAES(B2BOld.Skip(pos).Take(st).ToArray(), aesKey, 256).Length > 0 Then
                             Exit Do
                         End If
                         st = st + 1

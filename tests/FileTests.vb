@@ -164,4 +164,16 @@ Public Class FileTests
         Assert.Equal("saved by the timer", f.RTB1.Text.TrimEnd())
         CloseMainForm()
     End Sub
+
+    <Fact>
+    Public Sub EncryptedFileWhoseCipherHoldsTheMarkerComesBackWhole()
+        StartFresh()
+        Dim key() As Byte = Text.Encoding.UTF8.GetBytes("k")
+        Dim plain As String = "exam 199549" & vbCrLf ' its cipher holds the bytes "=|=" at a block boundary
+        For k As Integer = 1 To 40 : plain &= "row " & k & ": 0.000" & vbCrLf : Next
+        File.WriteAllText(EigeneDateienPfad & "plain.txt", plain)
+        Assert.True(clsCrypto.EncryptAESFile(EigeneDateienPfad & "plain.txt", EigeneDateienPfad & "plain.aes", key))
+        Assert.True(clsCrypto.DecryptAESFile(EigeneDateienPfad & "plain.aes", EigeneDateienPfad & "back.txt", key))
+        Assert.Equal(plain, File.ReadAllText(EigeneDateienPfad & "back.txt"))
+    End Sub
 End Class
