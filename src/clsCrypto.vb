@@ -368,7 +368,7 @@ Public Class clsCrypto
             encStream.FlushFinalBlock()
             Return ms
         Catch ex As Exception
-            Return Original
+            Return Nothing
         End Try
 
     End Function
@@ -497,17 +497,17 @@ Public Class clsCrypto
 
         Try
             Dim decStream As CryptoStream
-            ' Take the array of bytes we are decrypting
-            ' and wrap in into a memory stream that is
-            ' typecast as a CryptStream (the base class
-            ' of the read provider).
-            Dim encAlg As RijndaelManaged = Nothing
+            ' The bytes we are decrypting are written through
+            ' a decrypting CryptoStream into a memory stream,
+            ' with the key and IV EncryptAESObj uses.
+            Dim encAlg As New RijndaelManaged With {.KeySize = 256, .BlockSize = 128, .IV = aesIV}
+            encAlg.Key = New Rfc2898DeriveBytes(ByteArray2TextString(aesKey, 1, CodePages.UTF8), aesSalt).GetBytes(encAlg.KeySize \ 8)
 
-            Dim utf8e As New UTF8Encoding
             Dim ms As New MemoryStream()
-            decStream = New CryptoStream(ms, encAlg.CreateDecryptor(), CryptoStreamMode.Read)
+            decStream = New CryptoStream(ms, encAlg.CreateDecryptor(), CryptoStreamMode.Write)
 
-            decStream.Read(utf8e.GetBytes(Encrypted), 0, Encrypted.Length)
+            decStream.Write(Encrypted, 0, Encrypted.Length)
+            decStream.FlushFinalBlock()
             Return ms
         Catch ex As Exception
             WriteLog("clsCrypto.DecryptAESObj: " & ex.Message, logmode, 0, 0, True)
@@ -885,7 +885,7 @@ Public Class clsCrypto
         sdecrypt.Read(decrypted, 0, orgbytes.Length)
         ' machen wir einen string draus
         roundtrip = Encoding.ASCII.GetString(decrypted)
-        Return decrypted
+        Return encrypted
     End Function
     Public Shared Function CreateMD5Hash(Key() As Byte) As Byte()
         WriteLog("do clsCrypto.CreateMD5Hash: " & Key.ToString, 999, 0, 0, True)

@@ -176,4 +176,14 @@ Public Class FileTests
         Assert.True(clsCrypto.DecryptAESFile(EigeneDateienPfad & "plain.aes", EigeneDateienPfad & "back.txt", key))
         Assert.Equal(plain, File.ReadAllText(EigeneDateienPfad & "back.txt"))
     End Sub
+
+    <Fact>
+    Public Sub EncryptRoutinesGiveCipherAndTheObjectPairRoundTrips()
+        Dim key() As Byte = Text.Encoding.UTF8.GetBytes("k")
+        Assert.Equal(8, crypt.EncryptRC2(Text.Encoding.ASCII.GetBytes("0123456789abcdef"), "1.206").Length) ' one RC2 block
+        Dim data() As Byte = Text.Encoding.UTF8.GetBytes("right eye 1.206")
+        Dim sealed As MemoryStream = crypt.EncryptAESObj(data, key)
+        Assert.Equal(data, CType(clsCrypto.DecryptAESObj(sealed.ToArray(), key), MemoryStream).ToArray())
+        Assert.Null(crypt.EncryptAESObj("right eye 1.206", key))
+    End Sub
 End Class
