@@ -1076,7 +1076,7 @@ Public Class clsCrypto
         End If
         SendMessage(pb.Handle, &H410, col, 0)
         If Value <> pb.Value Then
-            pb.Value = Value - 1
+            pb.Value = Math.Max(Value - 1, pb.Minimum)
             pb.Value = Value
         End If
     End Sub

@@ -146,6 +146,14 @@ Public Class AccountTests
         CloseMainForm()
     End Sub
 
+    <Fact>
+    Public Sub PasswordBarGoesBackToItsMinimum()
+        Dim bar As New ProgressBar
+        crypt.ColorProgressbar(bar, clsCrypto.ProgressBarColor.Green, 80, 0, 100)
+        crypt.ColorProgressbar(bar, clsCrypto.ProgressBarColor.Red, 0, 0, 100)
+        Assert.Equal(0, bar.Value)
+    End Sub
+
     '''<summary>loginUser, with any login dialog it shows cancelled: True only when it needed none.</summary>
     Private Function LoginWithoutDialog() As Boolean
         Using t As New Timer With {.Interval = 100}
