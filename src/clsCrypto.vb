@@ -490,7 +490,7 @@ Public Class clsCrypto
         ' ist also ein ASCII-String, der alle Zeichen von 0-255 enthalten kann
         Dim Text As Byte() = TextString2ByteArray(was, CodePages.ANSI)
 
-        Return DecryptAES(Text, aesKey, 256)
+        Return cvtUTF82ASCII(DecryptAES(Text, aesKey, 256))
     End Function
     Public Shared Function DecryptAESObj(Encrypted As Object, aesKey() As Byte, Optional AESKeySize As Integer = 256) As Object
         ' achtung: Original und Encrypted müssen hier Bytearrys sein
