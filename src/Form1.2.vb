@@ -76,8 +76,8 @@ Partial Public Class Form1
 
         End If
 
-        ' The page counter is advanced once per PrintPage call and reset to 0 by printStandard
-        ' before printing starts. Page 1 is the right eye, 2 the left, 3 and 4 the same eyes
+        ' The page counter is advanced once per PrintPage call and reset to 0 by BeginPrint
+        ' before each print run, so the preview's print button starts at page 1 too. Page 1 is the right eye, 2 the left, 3 and 4 the same eyes
         ' with CheckBox1 set.
         Printer_AktPage = Printer_AktPage + 1
 
@@ -262,6 +262,10 @@ Err_:       WriteLog("Form1.PrintDocument1_PrintPage: " & Err.Description, logmo
         Resume Next
 
 
+    End Sub
+
+    Private Sub PrintDocument1_BeginPrint(sender As Object, e As System.Drawing.Printing.PrintEventArgs) Handles PrintDocument1.BeginPrint
+        Printer_AktPage = 0
     End Sub
 
     Private Sub cmdPrint_Click(sender As Object, e As EventArgs) Handles cmdPrint.Click

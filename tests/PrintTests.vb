@@ -29,6 +29,11 @@ Public Class PrintTests
         Assert.False(f.CheckBox1.Checked Or f.cbHori.Checked Or f.cbVert.Checked)
         Assert.True(f.CheckBox2.Checked)
         Assert.False(CurrentInversStateRA)
+        ' The preview's print button prints the same document again, from its first page.
+        preview = New PreviewPrintController
+        f.PrintDocument1.PrintController = preview
+        f.PrintDocument1.Print()
+        Assert.Equal(4, preview.GetPreviewPageInfo().Length)
         CloseMainForm()
     End Sub
 
