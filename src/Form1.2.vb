@@ -492,10 +492,11 @@ Err_:       WriteLog("Form1.PicB1_MouseWheel", logmode, Err.Number, 0, True)
                 Dim aesKeyArray() As Byte
                 ' The key store is decrypted with the old password and re-encrypted with the
                 ' new one, both as UTF-8 bytes with a 256-bit key size, so the stored key
-                ' stays the same and only its wrapping changes.
+                ' stays the same and only its wrapping changes. A store that does not decrypt
+                ' is left as it is.
                 buffer = clsCrypto.DecryptAES(GetFileBinary(MyAESTresor), TextString2ByteArray(typedinPwd, CodePages.UTF8), 256)
                 aesKeyArray = TextString2ByteArray(buffer, CodePages.UTF8)
-                PutFileBinary(MyAESTresor, clsCrypto.EncryptAES(aesKeyArray, TextString2ByteArray(typedinPwd2, CodePages.UTF8), 256), True)
+                If Len(buffer) > 0 Then PutFileBinary(MyAESTresor, clsCrypto.EncryptAES(aesKeyArray, TextString2ByteArray(typedinPwd2, CodePages.UTF8), 256), True)
 
             End If
 
