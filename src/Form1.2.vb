@@ -412,6 +412,7 @@ Err_:       WriteLog("Form1.PicB1_MouseWheel", logmode, Err.Number, 0, True)
     End Sub
 
     Private Sub PicB1_Paint(sender As System.Object, e As System.Windows.Forms.PaintEventArgs) Handles PicB1.Paint
+        If mygraphics IsNot Nothing Then mygraphics.Dispose()
         mygraphics = Nothing
         ' The screen Graphics only supplies the resolution for the new bitmap. After that,
         ' mygraphics is pointed at Picb1Bitmap.
@@ -419,8 +420,10 @@ Err_:       WriteLog("Form1.PicB1_MouseWheel", logmode, Err.Number, 0, True)
         mygraphics.SmoothingMode = SmoothMode
         ' A new bitmap the size of the picture box is created on every paint. PrintPage also
         ' draws from it.
+        If Picb1Bitmap IsNot Nothing Then Picb1Bitmap.Dispose()
         Picb1Bitmap = Nothing
         Picb1Bitmap = New Bitmap(PicB1.Width, PicB1.Height, mygraphics)
+        mygraphics.Dispose()
         mygraphics = Graphics.FromImage(Picb1Bitmap)
 
         Call DrawAmsler(Me, PicB1, cbHori.Checked, cbVert.Checked, CheckBox1.Checked, TreeView1, False)
