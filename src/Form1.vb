@@ -375,12 +375,11 @@ Err_handler:
                 WebBrowser1.Height = RTB1.Height
                 WebBrowser1.Navigate(getcorURL(WerbungStr, Me))
                 ' The browser loads asynchronously, so the loop polls every 100 ms until a
-                ' document with a body exists.
+                ' document with a body exists, for at most 20 passes.
                 Do 'Auf korrekten Aufbau warten.
                     nExtend = nExtend + 1
                     Pause2(100)
                     If Not (IsNothing(WebBrowser1.Document)) = True Or nExtend > 30 Then
-                        nExtend = 0
                         If Not (IsNothing(WebBrowser1.Document.Body)) Or nExtend > 20 Then Exit Do
                     End If
                 Loop
