@@ -493,6 +493,7 @@ Err_handler:
 
         Exit Sub
 ErrHandler:
+        If aesKeyOld IsNot Nothing Then aesKey = aesKeyOld ' a key typed for this load is not kept
         MsgBox_(mellanoFont, St(40), Me, MessageBoxButtons.OK, St(39), MessageBoxIcon.Error)
         ' After a load error the grid is fully reset so no half-loaded data stays on screen.
         ModLANLETRA.initAmslerBezier(Me, -1, -1, 0)
