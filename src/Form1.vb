@@ -98,12 +98,12 @@ Partial Public Class Form1
                     ' elements.
                     Array.Copy(AmslerBezierFeldH, AmslerBezierFeldHlA, (UBound(AmslerBezierFeldH, 1) + 1) * (UBound(AmslerBezierFeldH, 1) + 1) * 4)
                     Array.Copy(AmslerBezierFeldV, AmslerBezierFeldVlA, (UBound(AmslerBezierFeldV, 1) + 1) * (UBound(AmslerBezierFeldV, 1) + 1) * 4)
-                    Array.Copy(scotoma, scotomaLA, UBound(scotoma, 1) + 1)
+                    Array.Copy(scotoma, scotomaLA, scotoma.Length)
                 End If
                 If WelchesAuge = 0 Or WelchesAuge = 2 Then
                     Array.Copy(AmslerBezierFeldH, AmslerBezierFeldHrA, (UBound(AmslerBezierFeldH, 1) + 1) * (UBound(AmslerBezierFeldH, 1) + 1) * 4)
                     Array.Copy(AmslerBezierFeldV, AmslerBezierFeldVrA, (UBound(AmslerBezierFeldV, 1) + 1) * (UBound(AmslerBezierFeldV, 1) + 1) * 4)
-                    Array.Copy(scotoma, scotomaRA, UBound(scotoma, 1) + 1)
+                    Array.Copy(scotoma, scotomaRA, scotoma.Length)
                 End If
             End If
         Catch ex As Exception
