@@ -280,7 +280,7 @@ Err_handler:
 
         Dim StrWidth As Integer
         Dim lblTextUsedSize As New Drawing.SizeF
-        lblTextUsedSize = lblValues.CreateGraphics.MeasureString(St(26), lblValues.Font)
+        Using g As Graphics = lblValues.CreateGraphics : lblTextUsedSize = g.MeasureString(St(26), lblValues.Font) : End Using
         lblValues.Width = MussLTInt(lblTextUsedSize.Width + 5, PicB1.Left - lblValues.Left)
 
         cmdPrint.Enabled = True
