@@ -31,9 +31,9 @@ Public Class clsPrintForm
     ' Form an Jpg sichern (jpg Name, jpg Upstand 0-100%)
     Public Sub SaveAsJpg(ByVal mFrm As Form, ByVal Filename As String, Optional ByVal Ratio As Integer = 85)
         Try
-            Using bmp As New Bitmap(m_Frm.Width, m_Frm.Height)
+            Using bmp As New Bitmap(mFrm.Width, mFrm.Height)
                 Dim Rect As New Rectangle
-                Rect.Size = m_Frm.Size
+                Rect.Size = mFrm.Size
 
                 mFrm.DrawToBitmap(bmp, Rect)
 
