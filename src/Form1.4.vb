@@ -194,6 +194,7 @@ Err:
 
         WriteToIniFile(localinifile, "System", "Printer", SelPrinter, 3)
 
+        objfrmPrinterSel.Dispose()
         objfrmPrinterSel = Nothing
 
     End Sub
