@@ -203,7 +203,7 @@ Public Class frmDiary
                             img(impy).Top = gp(tby).Height + 10
                             img(impy).Width = gp(tby).Width - 20
                             img(impy).Height = img(impy).Width
-                            gp(tby).Height = (lby - pos + 2) * (tb(lby - impy - 1).Height + 5) + img(impy).Height
+                            gp(tby).Height = (lby - pos + 2) * (If(lby > 0, tb(lby - 1).Height, 25) + 5) + img(impy).Height
 
                             img(impy).BorderStyle = BorderStyle.Fixed3D
                             img(impy).ContextMenuStrip = picBoxMenu

@@ -93,6 +93,20 @@ Public Class SendTests
         CloseMainForm()
     End Sub
 
+    <Fact>
+    Public Sub DiaryBuildsTheTabsAfterAPictureBeforeAnyField()
+        StartFresh()
+        File.WriteAllText(MyDocFolder & "DiaryDB.xml", "<DiaryDB><container index=""0"" en=""Photo""><picture type=""image""/></container>" &
+                          "<container index=""1"" en=""Day""><caption en=""Remark""/><field type=""single""/></container></DiaryDB>")
+        Dim f As Form1 = MainForm()
+        f.ToolStripMenuItem5.PerformClick()
+        Dim d As frmDiary = Application.OpenForms.OfType(Of frmDiary).Single()
+        Dim tabs = d.TabC.TabPages.Cast(Of TabPage).Select(Function(t) t.Text).ToList()
+        d.Close()
+        Assert.Equal({"Photo", "Day"}, tabs)
+        CloseMainForm()
+    End Sub
+
     Private Function Shown(c As Control) As String
         If TypeOf c Is MaskedTextBox Then Return "field " & CType(c, MaskedTextBox).Mask
         If TypeOf c Is ListView Then Return "list " & String.Join("|", CType(c, ListView).Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
