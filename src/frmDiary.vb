@@ -187,6 +187,7 @@ Public Class frmDiary
                                 lb(n).Items.Add(msk)
                                 j += 1
                             End While
+                            j -= 1 ' Next j goes on with the line after the items
 
                             ReDim Preserve lb(UBound(lb) + 1)
 
