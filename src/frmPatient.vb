@@ -184,11 +184,12 @@ L0:
                 If seperateName Then
                     strResult = getName(cmbPats.Text, cmbPatsVornamen.Text)
                     ' Both boxes still show their hint texts, so confirmation is asked. Answering
-                    ' No clears the eye and skips the main patient list update.
+                    ' No clears the eye and the name, so no list is updated and no name returned.
                     If cmbPatsVornamen.Text = St(236) And cmbPats.Text = St(235) Then
                         Result = MsgBox_(app4eyesFont, St(307), MsgBoxO, MessageBoxButtons.YesNo, St(39), MessageBoxIcon.Information)
                         If Result = vbNo Then
                             optEye = 0
+                            strResult = "cancel"
                         End If
                     End If
                 Else
@@ -197,6 +198,7 @@ L0:
                         Result = MsgBox_(app4eyesFont, St(307), MsgBoxO, MessageBoxButtons.YesNo, St(39), MessageBoxIcon.Information)
                         If Result = vbNo Then
                             optEye = 0
+                            strResult = "cancel"
                         End If
                     End If
                 End If

@@ -51,6 +51,20 @@ Public Class FileTests
         CloseMainForm()
     End Sub
 
+    <Fact>
+    Public Sub NameDialogAnsweredNotToGoOnWithoutANameReturnsNone()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        seperateName = True
+        Dim p As New frmPatient With {.formUse = 1} ' as SaveFile opens it
+        Answer(Sub(d) d.BeginInvoke(Sub() CType(d, frmPatient).btnOK.PerformClick()),
+               Reply(DialogResult.No))
+        p.ShowDialog(f)
+        Assert.Equal("", p.strResult)
+        Assert.DoesNotContain(getName(St(235), St(236)), f.Patienten)
+        CloseMainForm()
+    End Sub
+
     ''' <summary>Saves the shown result as the file of an earlier day.</summary>
     Private Shared Sub SaveAsDay(f As Form1, remark As String, day As Date)
         f.RTB1.Text = remark
