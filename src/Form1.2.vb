@@ -76,8 +76,8 @@ Partial Public Class Form1
 
         End If
 
-        ' The page counter is advanced once per PrintPage call and reset to 0 by printStandard
-        ' before printing starts. Page 1 is the right eye, 2 the left, 3 and 4 the same eyes
+        ' The page counter is advanced once per PrintPage call and reset to 0 by BeginPrint
+        ' before each print run, so the preview's print button starts at page 1 too. Page 1 is the right eye, 2 the left, 3 and 4 the same eyes
         ' with CheckBox1 set.
         Printer_AktPage = Printer_AktPage + 1
 
@@ -264,6 +264,10 @@ Err_:       WriteLog("Form1.PrintDocument1_PrintPage: " & Err.Description, logmo
 
     End Sub
 
+    Private Sub PrintDocument1_BeginPrint(sender As Object, e As System.Drawing.Printing.PrintEventArgs) Handles PrintDocument1.BeginPrint
+        Printer_AktPage = 0
+    End Sub
+
     Private Sub cmdPrint_Click(sender As Object, e As EventArgs) Handles cmdPrint.Click
 
         cmdSave_Click(sender, e)
@@ -408,6 +412,7 @@ Err_:       WriteLog("Form1.PicB1_MouseWheel", logmode, Err.Number, 0, True)
     End Sub
 
     Private Sub PicB1_Paint(sender As System.Object, e As System.Windows.Forms.PaintEventArgs) Handles PicB1.Paint
+        If mygraphics IsNot Nothing Then mygraphics.Dispose()
         mygraphics = Nothing
         ' The screen Graphics only supplies the resolution for the new bitmap. After that,
         ' mygraphics is pointed at Picb1Bitmap.
@@ -415,8 +420,10 @@ Err_:       WriteLog("Form1.PicB1_MouseWheel", logmode, Err.Number, 0, True)
         mygraphics.SmoothingMode = SmoothMode
         ' A new bitmap the size of the picture box is created on every paint. PrintPage also
         ' draws from it.
+        If Picb1Bitmap IsNot Nothing Then Picb1Bitmap.Dispose()
         Picb1Bitmap = Nothing
         Picb1Bitmap = New Bitmap(PicB1.Width, PicB1.Height, mygraphics)
+        mygraphics.Dispose()
         mygraphics = Graphics.FromImage(Picb1Bitmap)
 
         Call DrawAmsler(Me, PicB1, cbHori.Checked, cbVert.Checked, CheckBox1.Checked, TreeView1, False)
@@ -488,10 +495,11 @@ Err_:       WriteLog("Form1.PicB1_MouseWheel", logmode, Err.Number, 0, True)
                 Dim aesKeyArray() As Byte
                 ' The key store is decrypted with the old password and re-encrypted with the
                 ' new one, both as UTF-8 bytes with a 256-bit key size, so the stored key
-                ' stays the same and only its wrapping changes.
+                ' stays the same and only its wrapping changes. A store that does not decrypt
+                ' is left as it is.
                 buffer = clsCrypto.DecryptAES(GetFileBinary(MyAESTresor), TextString2ByteArray(typedinPwd, CodePages.UTF8), 256)
                 aesKeyArray = TextString2ByteArray(buffer, CodePages.UTF8)
-                PutFileBinary(MyAESTresor, clsCrypto.EncryptAES(aesKeyArray, TextString2ByteArray(typedinPwd2, CodePages.UTF8), 256), True)
+                If Len(buffer) > 0 Then PutFileBinary(MyAESTresor, clsCrypto.EncryptAES(aesKeyArray, TextString2ByteArray(typedinPwd2, CodePages.UTF8), 256), True)
 
             End If
 

@@ -98,12 +98,12 @@ Partial Public Class Form1
                     ' elements.
                     Array.Copy(AmslerBezierFeldH, AmslerBezierFeldHlA, (UBound(AmslerBezierFeldH, 1) + 1) * (UBound(AmslerBezierFeldH, 1) + 1) * 4)
                     Array.Copy(AmslerBezierFeldV, AmslerBezierFeldVlA, (UBound(AmslerBezierFeldV, 1) + 1) * (UBound(AmslerBezierFeldV, 1) + 1) * 4)
-                    Array.Copy(scotoma, scotomaLA, UBound(scotoma, 1) + 1)
+                    Array.Copy(scotoma, scotomaLA, scotoma.Length)
                 End If
                 If WelchesAuge = 0 Or WelchesAuge = 2 Then
                     Array.Copy(AmslerBezierFeldH, AmslerBezierFeldHrA, (UBound(AmslerBezierFeldH, 1) + 1) * (UBound(AmslerBezierFeldH, 1) + 1) * 4)
                     Array.Copy(AmslerBezierFeldV, AmslerBezierFeldVrA, (UBound(AmslerBezierFeldV, 1) + 1) * (UBound(AmslerBezierFeldV, 1) + 1) * 4)
-                    Array.Copy(scotoma, scotomaRA, UBound(scotoma, 1) + 1)
+                    Array.Copy(scotoma, scotomaRA, scotoma.Length)
                 End If
             End If
         Catch ex As Exception
@@ -280,7 +280,7 @@ Err_handler:
 
         Dim StrWidth As Integer
         Dim lblTextUsedSize As New Drawing.SizeF
-        lblTextUsedSize = lblValues.CreateGraphics.MeasureString(St(26), lblValues.Font)
+        Using g As Graphics = lblValues.CreateGraphics : lblTextUsedSize = g.MeasureString(St(26), lblValues.Font) : End Using
         lblValues.Width = MussLTInt(lblTextUsedSize.Width + 5, PicB1.Left - lblValues.Left)
 
         cmdPrint.Enabled = True
@@ -375,12 +375,11 @@ Err_handler:
                 WebBrowser1.Height = RTB1.Height
                 WebBrowser1.Navigate(getcorURL(WerbungStr, Me))
                 ' The browser loads asynchronously, so the loop polls every 100 ms until a
-                ' document with a body exists.
+                ' document with a body exists, for at most 20 passes.
                 Do 'Auf korrekten Aufbau warten.
                     nExtend = nExtend + 1
                     Pause2(100)
                     If Not (IsNothing(WebBrowser1.Document)) = True Or nExtend > 30 Then
-                        nExtend = 0
                         If Not (IsNothing(WebBrowser1.Document.Body)) Or nExtend > 20 Then Exit Do
                     End If
                 Loop
@@ -494,6 +493,7 @@ Err_handler:
 
         Exit Sub
 ErrHandler:
+        If aesKeyOld IsNot Nothing Then aesKey = aesKeyOld ' a key typed for this load is not kept
         MsgBox_(mellanoFont, St(40), Me, MessageBoxButtons.OK, St(39), MessageBoxIcon.Error)
         ' After a load error the grid is fully reset so no half-loaded data stays on screen.
         ModLANLETRA.initAmslerBezier(Me, -1, -1, 0)
