@@ -593,7 +593,7 @@ Public Module BasicFunc
         pb.Visible = True : pb.Maximum = Math.Max(max, 1) : pb.Value = Math.Min(value, pb.Maximum)
         Application.DoEvents()
     End Sub
-    ''' <summary>Adds the files (empty entries skipped) to the zip, named relative to their common folder.</summary>
+    ''' <summary>Adds the files (empty entries skipped) to the zip, named relative to their common folder; a zip that cannot be written throws.</summary>
     Public Sub addFilesToArchiv(zipName As String, files() As String, pb As ToolStripProgressBar)
         Dim list() As String = If(files, New String() {}).Where(Function(f) FileEx(f)).ToArray()
         If list.Length = 0 Then Return
@@ -618,6 +618,7 @@ Public Module BasicFunc
             End Using
         Catch ex As Exception
             WriteLog("BasicFunc.addFilesToArchiv " & zipName & ": " & ex.Message, logmode)
+            Throw
         End Try
     End Sub
     ''' <summary>Extracts all files of the zip into destFolder (sub-folders kept); False on failure.</summary>

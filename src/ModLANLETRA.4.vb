@@ -311,6 +311,7 @@ Fehler:
 
             DataFileTitle = AddSlash(PutPath) & DataFileTitle
 
+            ScreenMousePointer(frm, MousePointer.hourglass)
             Names = GetSubFiles(MyDocFolder, "*.*", VERTRES, True)
             For i = 0 To UBound(Names)
                 ' A file that cannot be unlocked is logged and its entry emptied rather than
@@ -333,7 +334,6 @@ Fehler:
                 addFilesToArchiv(SysFileTitle, Names, frm.ToolStripProgressBar1)
             End If
 
-            ScreenMousePointer(frm, MousePointer.hourglass)
             frm.ToolStripProgressBar1.Visible = False
 
             ' Written only after both archives finish. If an exception skips this line, the
@@ -341,6 +341,7 @@ Fehler:
             WriteToIniFile(iniFile, "System", "BackupLastDate", Now.ToString())
         Catch ex As Exception
             WriteLog("ModLANLETRA.backItUp: " & ex.Message)
+            MsgBox_(mellanoFont, ex.Message, frm, MessageBoxButtons.OK, St(39), MessageBoxIcon.Error)
         Finally
             ScreenMousePointer(frm, MousePointer.normal)
         End Try

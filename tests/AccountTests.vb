@@ -125,6 +125,21 @@ Public Class AccountTests
     End Sub
 
     <Fact>
+    Public Sub BackupOnCloseIntoAFolderThatIsGoneIsReported()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.CalibrationToolStripMenuItem.PerformClick()
+        CreateDir(EigeneDateienPfad & "stick")
+        WriteToIniFile(iniFile, "System", "BackupPath", EigeneDateienPfad & "stick/backups")
+        Dim shown As String = ""
+        Answer(Reply(DialogResult.Yes), Sub(d) shown = Said(d))
+        f.Close()
+        WindowsApplication1.My.MyProject.Forms.Form1 = Nothing
+        Assert.Contains("LANLETRA-Backup_DATA_", shown)
+        Assert.Equal("", cvtNothingStr(ReadFromIniFile(iniFile, "System", "BackupLastDate", "", IniRetVal.Text)))
+    End Sub
+
+    <Fact>
     Public Sub SearchSelectsTheFoundEntryOrSaysNotFound()
         StartFresh()
         Dim f As Form1 = MainForm()
