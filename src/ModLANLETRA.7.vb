@@ -275,7 +275,7 @@ L0:
             ' The name is appended directly, so HistoryFolder must end with a path separator.
             ' loadRTBHistory builds the same path.
             ret = PutFileBinary(HistoryFolder & Kdnr & ".rtf", TextString2ByteArray(data, CodePages.UTF8), True)
-            Return True
+            Return ret
 
         Catch ex As Exception
             WriteLog("ModLANLETRA.saveRTBHistory: " & Err.Description, 0, 0, 0, True)
@@ -314,9 +314,9 @@ L0:
 
             Dim s As String
             s = GetTextFile(TreeViewLockFile, 8, True, vbCrLf)
-            ' Ownership is an exact match of the lock file text against the domain name that
+            ' Ownership is an exact match of the lock file text against the workstation name that
             ' lockNetTreeview writes.
-            Return s = Environment.UserDomainName.ToString
+            Return s = Environment.MachineName
 
         Catch ex As Exception
             WriteLog("ModLANLETRA.lockNettreeviewIsMe: " & ex.Message, logmode, 0, 0, True)
@@ -351,7 +351,7 @@ L0:
             ' The shared tree is reloaded before the lock file is written, so this workstation
             ' starts from the state the previous holder saved.
             TreeviewLoad(tv, TreeViewBackupFile, aesKey, il)
-            PutTextFile(TreeViewLockFile, Environment.UserDomainName.ToString, False, 0, False)
+            PutTextFile(TreeViewLockFile, Environment.MachineName, False, 0, False)
 
             Return True
 
@@ -445,6 +445,7 @@ L0:
             ' first failed write. fileUnLock runs only after all three writes succeed.
             unlockMeasureFile = WriteToIniFile(NETini, "Files", _FiNa, "none", 3, False, "", 0)
             If unlockMeasureFile Then
+                unlockMeasureFile = False
                 If WriteToIniFile(NETini, "Lock Time", _FiNa, "01.01.1900", 3, False, "", 0) Then
                     If WriteToIniFile(NETini, "Locked by", _FiNa, "none", 3, False, "", 0) Then
                         unlockMeasureFile = clsNetwork.fileUnLock(FiNa)

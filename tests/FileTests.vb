@@ -164,4 +164,11 @@ Public Class FileTests
         Assert.Equal("saved by the timer", f.RTB1.Text.TrimEnd())
         CloseMainForm()
     End Sub
+
+    <Fact>
+    Public Sub HistoryThatCannotBeWrittenIsNotReportedAsSaved()
+        StartFresh()
+        CreateDir(HistoryFolder & "1000.rtf") ' a folder where the history file belongs
+        Assert.False(saveRTBHistory("1000", "{\rtf1 seen today}"))
+    End Sub
 End Class
