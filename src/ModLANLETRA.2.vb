@@ -598,7 +598,10 @@ Partial Module ModLANLETRA
 
         If FileEx(PatDBFile) Then
 
+            ' A file that cannot be opened leaves TView as it was.
+            TViewFS = Nothing
             TViewFS = New FileStream(PatDBFile, FileMode.Open, FileAccess.Read)
+            If IsNothing(TViewFS) Then Exit Sub
             TViewBR = New BinaryReader(TViewFS)
             TViewBR.BaseStream.Seek(0, SeekOrigin.Begin)
             ' The loop ends at end of file, on an empty valstr, or when Abbruch is set. valstr
@@ -635,8 +638,8 @@ Partial Module ModLANLETRA
                                     tviewrec.MetaE = Val_(subval(3))
                                     If subval.Length > 4 Then
                                         tviewrec.MetaA = Val_(subval(4))
-                                        tviewrec.Scotom = Val_(subval(5))
-                                        tviewrec.Spacing = Val_(subval(6))
+                                        If subval.Length > 5 Then tviewrec.Scotom = Val_(subval(5))
+                                        If subval.Length > 6 Then tviewrec.Spacing = Val_(subval(6))
                                     End If
                                 End If
                             End If
@@ -782,7 +785,7 @@ ERR1:
         ' left checked when the dialog closed.
         retcb1 = f4.CheckBox1.Checked
         retcb2 = f4.CheckBox2.Checked
-        f4 = Nothing
+        f4.Dispose()
 
         MsgBoxMod = r
 
