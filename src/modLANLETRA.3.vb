@@ -15,7 +15,7 @@ Partial Module ModLANLETRA
 
         ' The array is sorted before it is written, so the file holds the records in sorted order.
         Call sortDataStructure(TView, 7)
-        TViewFS = New FileStream(PatDBFile, FileMode.OpenOrCreate, FileAccess.Write)
+        TViewFS = New FileStream(PatDBFile, FileMode.Create, FileAccess.Write)
         TViewBW = New BinaryWriter(TViewFS)
         TViewBW.BaseStream.Seek(0, SeekOrigin.Begin)
         If Not IsNothing(pgb) Then
@@ -464,7 +464,7 @@ ErrExit:
             ScreenSize.X = 0
             ScreenSize.Y = 0
             For i As Integer = 0 To Screen.AllScreens.Count - 1
-                ScreenSize.X = Screen.AllScreens(i).Bounds.Width
+                ScreenSize.X += Screen.AllScreens(i).Bounds.Width
                 ' Y ends up as the tallest screen height across all monitors.
                 If ScreenSize.Y < Screen.AllScreens(i).Bounds.Height Then ScreenSize.Y = Screen.AllScreens(i).Bounds.Height
             Next
