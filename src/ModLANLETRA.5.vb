@@ -71,6 +71,8 @@ Partial Module ModLANLETRA
                 Else
                     myret = 1
                 End If
+            Else
+                myret = 1
             End If
             frm.ToolStripProgressBar1.Visible = False
             ScreenMousePointer(frm, MousePointer.normal)
@@ -341,7 +343,7 @@ ErrorHandler:
         T = clsNTP.GetTime()
         ' When the time service returns the default date, the local clock is read through the
         ' write time of a temporary file.
-        If T.ToString = "01.01.0001 00:00:00" Then
+        If T = Date.MinValue Then
             useFi = MyDocFolder & cvtBase642Hex(SerialHash) & ".txt"
             PutTextFile(useFi, "Test", False, 0, False)
             T = File.GetLastWriteTime(useFi)
@@ -401,7 +403,7 @@ ErrorHandler:
             If UseKdNrInTree Then
                 exNode.Text = x.KdNr
             End If
-            While entryPos < exNode.Nodes.Count - 1
+            While entryPos < exNode.Nodes.Count
                 If Not exNode.Nodes(entryPos) Is Nothing Then
                     If GetFileName(FiNa, True, "\", False, 0) = exNode.Nodes(entryPos).Tag.ToString Then Exit While
                     entryPos = entryPos + 1
@@ -465,7 +467,7 @@ ErrorHandler:
                 If frm.RA.Checked Then
                     TV.SelectedNode = exNode.Nodes(exNode.Nodes.Count - 1).Nodes.Item(0)
                 Else
-                    TV.SelectedNode = exNode.Nodes(exNode.Nodes.Count - 1).Nodes.Item(0)
+                    TV.SelectedNode = exNode.Nodes(exNode.Nodes.Count - 1).Nodes.Item(1)
                 End If
             End If
             TreeviewHasChanged = True
