@@ -25,6 +25,7 @@ Partial Module ModLANLETRA
         ' Check if Timestamp is already existent in TV
         If findTagInTreeview(frm, tv, GetFileName(FiNa, True, "\", False, 0)) Then
             LastLoadFiNa = ""
+            ScreenMousePointer(frm, MousePointer.normal)
             Return False   ' File exists already regarding it's Timestamp
         End If
 
@@ -301,11 +302,12 @@ L0:
         Dim sDta As StammPatDataStrk = initStammPatData()
         Try
             sDta = GetMasterData(KdNr, "", "")
+            ' An unknown number has no record to flag.
+            If sDta.NachName & sDta.Vorname = "" Then Return False
             ' Removal only flags the record as deleted and rewrites it; the section and its key
             ' mapping stay in the file.
             sDta.deleted = True
-            SaveMasterData(sDta)
-            retval = True
+            retval = SaveMasterData(sDta)
         Catch ex As Exception
             WriteLog("ModLANLETRA.RemoveMasterData: " & ex.Message, logmode, 0, 0, True)
         End Try
@@ -470,7 +472,9 @@ L0:
             For j = 0 To TV.Nodes.Count - 1
                 Patstr = TV.Nodes(j).Text
                 Patstr = MaskAText(Patstr, 2, -1, "*")
+                TV.Nodes(j).Text = Patstr
             Next
+            retVal = True
 
         Catch ex As Exception
             WriteLog("ModLANLETRA.MaskThePatients: " & Err().Description, logmode, 0, 0, True)
@@ -507,10 +511,10 @@ L0:
             SplArray = Split(KeySec, vbCrLf)
             i = 0
             found = False
-            ' Takes the first [Keys] line containing "=" followed by the number,
-            ' case-insensitively, and deletes that key.
+            ' Takes the first [Keys] line ending in "=" and the number, case-insensitively, and
+            ' deletes that key.
             Do While Not found And i <= UBound(SplArray)
-                If InStr(SplArray(i), "=" & KdNr, vbTextCompare) > 0 Then
+                If InStr(SplArray(i) & vbCrLf, "=" & KdNr & vbCrLf, vbTextCompare) > 0 Then
                     found = True
                 Else
 
