@@ -280,10 +280,10 @@ Partial Module ModLANLETRA
                 ' first move and override .txt File
                 If ext = ".txt" Then
                     'analyze lanletra acc txt file
-                    If files(i) = AccFile Then
+                    If files(i) = ModLANLETRA.AccFile Then
                         ' copy lanletra acc txt file if not present
                         If BasicFunc.FileEx(DestFile) Then
-                            accfile = BasicFunc.GetTextFile(AccFile)
+                            accfile = BasicFunc.GetTextFile(ModLANLETRA.AccFile)
                             BasicFunc.PutTextFile(DestFile, accfile, True)
                         Else
                             BasicFunc.CopyFile(files(i), DestFile, False, False, False)

@@ -28,9 +28,8 @@ Partial Module ModLANLETRA
             Dim strNameMod As String = formatNameText(strName, 0)
             Dim pst As StammPatDataStrk 'akt. Pat
             pst = GetNamesFromStamm(strNameMod)
-            ' FindString matches by prefix, so a name that starts an existing entry is not added
-            ' again. Empty names are never added.
-            Dim idx As Integer = frm.cmbPatient.FindString(strNameMod)
+            ' A name already in the list is not added again. Empty names are never added.
+            Dim idx As Integer = frm.cmbPatient.FindStringExact(strNameMod)
             If idx < 0 And (strNameMod.Length > 0) Then
                 frm.cmbPatient.Items.Add(strNameMod)
                 StammPat.DatahasChanged = True
