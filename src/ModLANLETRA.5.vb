@@ -23,7 +23,7 @@ Partial Module ModLANLETRA
                 AktDateiZeit = DDatum
                 FlA(0) = ""
                 FlA(1) = ""
-                For i = 1 To UBound(FiA) Step 1
+                For i = 0 To UBound(FiA) Step 1
                     If InStr(FiA(i), "_DATA_", CompareMethod.Text) > 0 Then
                         AktDateiZeit = File.GetLastWriteTime(FiA(i))
                         ' Only files at least one minute newer replace the current pick, so among
