@@ -200,4 +200,11 @@ Public Class FileTests
         Assert.Equal(data, CType(clsCrypto.DecryptAESObj(sealed.ToArray(), key), MemoryStream).ToArray())
         Assert.Null(crypt.EncryptAESObj("right eye 1.206", key))
     End Sub
+
+    <Fact>
+    Public Sub HistoryThatCannotBeWrittenIsNotReportedAsSaved()
+        StartFresh()
+        CreateDir(HistoryFolder & "1000.rtf") ' a folder where the history file belongs
+        Assert.False(saveRTBHistory("1000", "{\rtf1 seen today}"))
+    End Sub
 End Class
