@@ -72,6 +72,8 @@ Partial Module ModLANLETRA
                     If cmbPatText.Length > 0 Then
                         frm.cmbPatient.Text = cmbPatText
                     Else
+                        codepg = tmpCodePage
+                        frm.cmdSave.Enabled = ModLANLETRA.HasChanged And Not AutoSave
                         saveActive = False
                         Return False
                     End If
@@ -159,9 +161,9 @@ Partial Module ModLANLETRA
                     SaveDialog.FileName = ResultPath
                     res = New Byte(FileLen - 1) {}
                     If ignoreNetwork = False Then clsNetwork.fileUnLock(ResultPath)
-                    ' OpenFile uses FileName even when the dialog was never shown. The file is
-                    ' created or truncated here, before any payload bytes exist.
-                    Dim output As IO.Stream = SaveDialog.OpenFile()
+                    ' Header and payload are gathered in memory; the file is only written once
+                    ' both are complete, so a failure on the way leaves an existing file as it was.
+                    Dim output As New IO.MemoryStream()
                     ' The first two header bytes are the second and third characters of
                     ' stdFileExt, so changing the extension changes the file signature too.
                     n(0) = Asc(Mid(stdFileExt, 2, 1))        'Date "0"
@@ -435,7 +437,7 @@ Partial Module ModLANLETRA
                         ' format and grid count can be read without the key.
                         output.Write(n, 0, n.Length)                       'Dateikopf=n() schreiben
                         output.Write(Rr, 0, Rr.Length)                     'Binary ByteArray() schreiben
-                        output.Close()
+                        IO.File.WriteAllBytes(SaveDialog.FileName, output.ToArray())
                         ' All three timestamps take FileDate, parsed by CDate with the current
                         ' culture.
                         If FileDate.Length > 0 Then

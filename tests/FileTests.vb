@@ -164,4 +164,22 @@ Public Class FileTests
         Assert.Equal("saved by the timer", f.RTB1.Text.TrimEnd())
         CloseMainForm()
     End Sub
+    <Fact>
+    Public Sub ACancelledOrFailedSaveKeepsTheSavedResultAndTheSaveButton()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.cmdSave.PerformClick()
+        Dim saved() As Byte = File.ReadAllBytes(UserDateiname)
+        f.cbHori.Checked = True
+        ClickAt(f, AmslerBezierFeldH(3, 2, 1).X, AmslerBezierFeldH(3, 2, 1).Y + 4)
+        UserVersion = "P" : f.cmbPatient.Text = "" ' the patient version asks for the patient
+        Answer(Reply(DialogResult.Cancel))
+        f.cmdSave.PerformClick()
+        Assert.True(f.cmdSave.Enabled)
+        UserVersion = "S"
+        aesKey = Nothing ' the encryption fails
+        f.cmdSave.PerformClick()
+        Assert.Equal(saved, File.ReadAllBytes(UserDateiname))
+        CloseMainForm()
+    End Sub
 End Class
