@@ -286,17 +286,21 @@ Partial Module ModLANLETRA
 
     Public Sub PrintPictureBox(ByRef pb As PictureBox)
         Try
-            ' The box is kept in PicBox2Printer because the PrintPage handler draws from it.
-            PicBox2Printer = pb
+            ' PicBox2Printer holds a picture of the box, as it shows, because the PrintPage
+            ' handler draws from it; the box keeps its own image.
+            PicBox2Printer = New PictureBox With {.Name = pb.Name}
             Dim Printer As Graphics = pb.CreateGraphics
             Dim bmp As Bitmap = New Bitmap(pb.Width, pb.Height, Printer)
+            Printer.Dispose()
+            pb.DrawToBitmap(bmp, New Rectangle(0, 0, pb.Width, pb.Height))
             PicBox2Printer.Image = bmp
             Dim pgdlg As PrintDialog
             pgdlg = New System.Windows.Forms.PrintDialog
+            ' The dialog writes the chosen printer into the document's settings.
+            pgdlg.Document = ModLANLETRA.printPicture
             ' The job is printed only when the dialog returns OK.
             If pgdlg.ShowDialog = Windows.Forms.DialogResult.OK Then
                 ModLANLETRA.printPicture.DocumentName = PicBox2Printer.Name
-                pgdlg.Document = ModLANLETRA.printPicture
                 ModLANLETRA.printPicture.Print()
             End If
         Catch ex As Exception

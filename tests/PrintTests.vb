@@ -143,6 +143,24 @@ Public Class PrintTests
         Finish(f)
     End Sub
 
+    <Fact>
+    Public Sub PictureBoxPrintsWhatItShowsAsChosenInTheDialogAndKeepsItsImage()
+        StartFresh()
+        Dim shown As New Bitmap(40, 30)
+        Using g As Graphics = Graphics.FromImage(shown) : g.Clear(Color.Red) : End Using
+        Dim pb As New PictureBox With {.Size = shown.Size, .Image = shown}
+        Dim preview As New PreviewPrintController
+        printPicture.PrintController = preview
+        Answer(Sub(d)
+                   d.Controls.OfType(Of GroupBox).SelectMany(Function(g) g.Controls.OfType(Of NumericUpDown)).Single().Value = 2
+                   CType(d.AcceptButton, Button).PerformClick()
+               End Sub)
+        PrintPictureBox(pb)
+        Assert.Equal(2S, printPicture.PrinterSettings.Copies)
+        Assert.Same(shown, pb.Image)
+        Assert.Equal(Color.Red.ToArgb, CType(preview.GetPreviewPageInfo().Single().Image, Bitmap).GetPixel(5, 5).ToArgb)
+    End Sub
+
     ''' <summary>The pages that Print gives, drawn by a print preview.</summary>
     Private Function PrintedPages(f As Form1) As Bitmap()
         Dim preview As New PreviewPrintController
