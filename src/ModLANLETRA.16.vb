@@ -7,9 +7,9 @@ Imports System.Text
 Partial Module ModLANLETRA
 
     ''' <summary>
-    ''' This returns "" when the extension is not ".rsa" and when any step throws, because the
-    ''' exception is swallowed. It returns St(39) when the private key cannot be decrypted and
-    ''' St(267) when the passphrase or the name comes out empty.
+    ''' This returns "" when the extension is not ".rsa". It returns St(39) when the private key
+    ''' cannot be decrypted or any step throws (logged), and St(267) when the passphrase or the
+    ''' name comes out empty.
     ''' </summary>
     Public Function GetPatNameFromMeasurement(ByVal FiNa As String) As String
         Dim s, encSession As Byte()
@@ -121,7 +121,8 @@ Partial Module ModLANLETRA
             End If
 
         Catch ex As Exception
-
+            WriteLog("ModLANLETRA.GetPatNameFromMeasurement: " & ex.Message, logmode, 0, 0, True)
+            GetPatNameFromMeasurement = St(39)
         End Try
     End Function
 
@@ -161,10 +162,9 @@ Partial Module ModLANLETRA
             k = UBound(s)
             For i = 0 To k
                 If s(i).Length > 0 Then
-                    ' FindString matches by prefix and ignores case, so a name that begins an
-                    ' entry already listed is not added. For example, "A" is skipped when "A, B"
-                    ' is present.
-                    j = cmb.FindString(s(i))
+                    ' FindStringExact ignores case, so only a name already listed as a whole,
+                    ' in any case, is not added again.
+                    j = cmb.FindStringExact(s(i))
                     If j < 0 Then
                         cmb.Items.Add(s(i))
                     End If
@@ -209,7 +209,7 @@ Partial Module ModLANLETRA
         If lang = "portuguese" Then LangShortCut = "pt" ' Portuguese | Português
         If lang = "swedish" Then LangShortCut = "sv" ' Swedish | Svenska  
         If lang = "serbian" Then LangShortCut = "sr" ' Serbian | Српски језик
-        If lang = "slovak" Then LangShortCut = "sl" ' Slovak | Slovenčina
+        If lang = "slovak" Then LangShortCut = "sk" ' Slovak | Slovenčina
         If lang = "czech" Then LangShortCut = "cs" ' Czech | Čeština
         If lang = "turkish" Then LangShortCut = "tr" ' Turkish | Türkçe
         If lang = "welsh" Then LangShortCut = "cy" ' Welsh | Cymraeg

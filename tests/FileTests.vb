@@ -182,4 +182,14 @@ Public Class FileTests
         Assert.Equal(saved, File.ReadAllBytes(UserDateiname))
         CloseMainForm()
     End Sub
+    <Fact>
+    Public Sub PatientListAddsAStoredNameThatBeginsAListedOne()
+        StartFresh()
+        SaveMasterData(New StammPatDataStrk With {.NachName = "Doe", .Vorname = "Jan"})
+        SaveMasterData(New StammPatDataStrk With {.NachName = "Roe", .Vorname = "Max"})
+        Dim tv As New TreeView, cmb As New ComboBox
+        tv.Nodes.Add(getName("Doe", "Janet"))
+        addPatfromTree(cmb, tv, New ToolStripProgressBar)
+        Assert.Contains(getName("Doe", "Jan"), cmb.Items.Cast(Of String))
+    End Sub
 End Class

@@ -13,4 +13,13 @@ Public Class StartTests
         Answer(Sub(f) CType(f, frmLogin).Cancel.PerformClick())
         Assert.False(loginUser())
     End Sub
+
+    <Fact>
+    Public Sub SlovakLanguageFileGivesTheSlovakCode()
+        StartFresh()
+        Dim lng As String = MyDocFolder & "Slovak.lng"
+        File.WriteAllText(lng, "; slovak")
+        loadLanguage(lng)
+        Assert.Equal("sk", CurrLanguage)
+    End Sub
 End Class
