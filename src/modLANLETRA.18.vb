@@ -10,8 +10,8 @@ Partial Module ModLANLETRA
             Dim s As String = ReadFromIniFile(localinifile, Header, item, def, IniRetVal.Text, "", 0)
             Dim sarr() As String = Split(s, ",")
             For i = 0 To UBound(sarr)
-                ' Any value below 100, or one that does not parse, is raised to 100 before use.
-                If Val_(sarr(i), True, True, False) < 100.0 Then sarr(i) = 100
+                ' Any value below 100 but 0 (not set) is raised to 100 before use.
+                If Val_(sarr(i), True, True, False) < 100.0 And Val_(sarr(i), True, True, False) <> 0 Then sarr(i) = 100
             Next
             If reset Or ((Val_(sarr(0), True, True, False) = 0) And Val_(sarr(1), True, True, False) = 0) Then
                 ' This centres the form on the primary screen.
@@ -234,7 +234,7 @@ Partial Module ModLANLETRA
                 If TypeOf ctrl Is ListView Then
                     k = DirectCast(ctrl, ListView).Items.Count
                     ' Each ListView item takes its own slot as "text, dataDelim, true/false". The
-                    ' array grows one slot at a time while items overflow it.
+                    ' array grows one empty slot at a time while items overflow it.
                     For j = 0 To k - 1
                         ctrlcontent(i + j) = DirectCast(ctrl, ListView).Items(j).Text
                         If DirectCast(ctrl, ListView).Items(j).Checked Then
@@ -244,6 +244,7 @@ Partial Module ModLANLETRA
                         End If
                         If (i + j + 1) > UBound(ctrlcontent) Then
                             ReDim Preserve ctrlcontent(UBound(ctrlcontent) + 1)
+                            ctrlcontent(UBound(ctrlcontent)) = ""
                         End If
                     Next
                     i += k
@@ -263,8 +264,8 @@ Partial Module ModLANLETRA
             WriteLog("modLANLETRA.GetControlsContent: " & ex.Message, logmode, 0, 0, True)
         Finally
             Dim ix As Integer = 0
-            ' This scans to the first Nothing slot, which can only come from ReDim Preserve
-            ' growth, and cuts the array there.
+            ' This scans to the first Nothing slot and cuts the array there. Every slot is
+            ' filled, so nothing is cut.
             While (ctrlcontent(ix) IsNot Nothing) And ix < UBound(ctrlcontent)
                 ix += 1
             End While
@@ -343,18 +344,18 @@ Partial Module ModLANLETRA
                     ' Fields are record number, UTC file time, Base64 SHA-256 of the last line
                     ' read, and hex ciphertext. None of these encodings contains ":", so splitting
                     ' the line on ":" always gives the hash as field 2.
-                    rs = Format(record_no, "000000000") & ":" & tstamp & ":" & hash0 & ":" & enc_content & vbLf
+                    rs = Format(record_no + 1, "000000000") & ":" & tstamp & ":" & hash0 & ":" & enc_content & vbLf
                 Else
                     rnd = GetTickCount() + Val(clsCrypto.GenRandomInt(GetTickCount(), GetTickCount() * 5))
                     rs = tstamp
                     '--- header line
                     ReDim rsSplit(1)
                     hash0 = Byte2Base64(clsCrypto.CreateSHA256Hash(TextString2ByteArray(rnd.ToString, CodePages.UTF8)))
-                    rsSplit(0) = "_origin0_:" & tstamp & ":" & hash0 & vbLf
-                    ' The first record chains to the hash of the header text, including its
-                    ' trailing vbLf.
+                    rsSplit(0) = "_origin0_:" & tstamp & ":" & hash0
+                    ' The header line is written first and the first record chains to the hash
+                    ' of its text, as the check reads it back.
                     hash0 = Byte2Base64(clsCrypto.CreateSHA256Hash(TextString2ByteArray(rsSplit(0), CodePages.UTF8)))
-                    rs = "000000001:" & tstamp & ":" & hash0 & ":" & enc_content & vbLf
+                    rs = rsSplit(0) & vbLf & "000000001:" & tstamp & ":" & hash0 & ":" & enc_content & vbLf
                 End If
                 If rs.Length > 0 Then
                     PutTextFile(FiNa, rs, True, 0, False)

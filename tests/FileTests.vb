@@ -164,6 +164,7 @@ Public Class FileTests
         Assert.Equal("saved by the timer", f.RTB1.Text.TrimEnd())
         CloseMainForm()
     End Sub
+
     <Fact>
     Public Sub ACancelledOrFailedSaveKeepsTheSavedResultAndTheSaveButton()
         StartFresh()
@@ -182,6 +183,7 @@ Public Class FileTests
         Assert.Equal(saved, File.ReadAllBytes(UserDateiname))
         CloseMainForm()
     End Sub
+
     <Fact>
     Public Sub PatientListAddsAStoredNameThatBeginsAListedOne()
         StartFresh()
@@ -191,5 +193,24 @@ Public Class FileTests
         tv.Nodes.Add(getName("Doe", "Janet"))
         addPatfromTree(cmb, tv, New ToolStripProgressBar)
         Assert.Contains(getName("Doe", "Jan"), cmb.Items.Cast(Of String))
+    End Sub
+
+    <Fact>
+    Public Sub DiaryContentKeepsTheFieldsAfterAList()
+        Dim page As New Panel, list As New ListView With {.CheckBoxes = True}, box As New GroupBox
+        list.Items.Add("Headache").Checked = True : list.Items.Add("Glare")
+        box.Controls.Add(New MaskedTextBox With {.Text = "7"})
+        page.Controls.AddRange({list, box})
+        Assert.Contains("7", GetControlsContent(page))
+    End Sub
+
+    <Fact>
+    Public Sub ReportFileStartsWithTheHeaderItsFirstRecordChainsTo()
+        StartFresh()
+        ProtocolEnabled = True
+        Dim report As String = MyDocFolder & "report.txt"
+        writeReportRecord(report, "first", "key")
+        Assert.StartsWith("_origin0_:", File.ReadAllLines(report)(0))
+        Assert.False(checkReportBlockchain(report))
     End Sub
 End Class
