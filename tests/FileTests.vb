@@ -207,4 +207,53 @@ Public Class FileTests
         CreateDir(HistoryFolder & "1000.rtf") ' a folder where the history file belongs
         Assert.False(saveRTBHistory("1000", "{\rtf1 seen today}"))
     End Sub
+
+    <Fact>
+    Public Sub ACancelledOrFailedSaveKeepsTheSavedResultAndTheSaveButton()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.cmdSave.PerformClick()
+        Dim saved() As Byte = File.ReadAllBytes(UserDateiname)
+        f.cbHori.Checked = True
+        ClickAt(f, AmslerBezierFeldH(3, 2, 1).X, AmslerBezierFeldH(3, 2, 1).Y + 4)
+        UserVersion = "P" : f.cmbPatient.Text = "" ' the patient version asks for the patient
+        Answer(Reply(DialogResult.Cancel))
+        f.cmdSave.PerformClick()
+        Assert.True(f.cmdSave.Enabled)
+        UserVersion = "S"
+        aesKey = Nothing ' the encryption fails
+        f.cmdSave.PerformClick()
+        Assert.Equal(saved, File.ReadAllBytes(UserDateiname))
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub PatientListAddsAStoredNameThatBeginsAListedOne()
+        StartFresh()
+        SaveMasterData(New StammPatDataStrk With {.NachName = "Doe", .Vorname = "Jan"})
+        SaveMasterData(New StammPatDataStrk With {.NachName = "Roe", .Vorname = "Max"})
+        Dim tv As New TreeView, cmb As New ComboBox
+        tv.Nodes.Add(getName("Doe", "Janet"))
+        addPatfromTree(cmb, tv, New ToolStripProgressBar)
+        Assert.Contains(getName("Doe", "Jan"), cmb.Items.Cast(Of String))
+    End Sub
+
+    <Fact>
+    Public Sub DiaryContentKeepsTheFieldsAfterAList()
+        Dim page As New Panel, list As New ListView With {.CheckBoxes = True}, box As New GroupBox
+        list.Items.Add("Headache").Checked = True : list.Items.Add("Glare")
+        box.Controls.Add(New MaskedTextBox With {.Text = "7"})
+        page.Controls.AddRange({list, box})
+        Assert.Contains("7", GetControlsContent(page))
+    End Sub
+
+    <Fact>
+    Public Sub ReportFileStartsWithTheHeaderItsFirstRecordChainsTo()
+        StartFresh()
+        ProtocolEnabled = True
+        Dim report As String = MyDocFolder & "report.txt"
+        writeReportRecord(report, "first", "key")
+        Assert.StartsWith("_origin0_:", File.ReadAllLines(report)(0))
+        Assert.False(checkReportBlockchain(report))
+    End Sub
 End Class
