@@ -102,14 +102,14 @@ Partial Module ModLANLETRA
                     If frm.LA.Checked Then
                         Array.Copy(AmslerBezierFeldH, AmslerBezierFeldHlA, (UBound(AmslerBezierFeldH, 1) + 1) * (UBound(AmslerBezierFeldH, 1) + 1) * 4)
                         Array.Copy(AmslerBezierFeldV, AmslerBezierFeldVlA, (UBound(AmslerBezierFeldV, 1) + 1) * (UBound(AmslerBezierFeldV, 1) + 1) * 4)
-                        Array.Copy(scotoma, scotomaLA, UBound(scotoma, 1) + 1)
-                        Array.Copy(scotoma_Meta, scotomaLA_Meta, UBound(scotoma_Meta, 1) + 1)
+                        Array.Copy(scotoma, scotomaLA, scotoma.Length)
+                        Array.Copy(scotoma_Meta, scotomaLA_Meta, scotoma_Meta.Length)
                     End If
                     If frm.RA.Checked Then
                         Array.Copy(AmslerBezierFeldH, AmslerBezierFeldHrA, (UBound(AmslerBezierFeldH, 1) + 1) * (UBound(AmslerBezierFeldH, 1) + 1) * 4)
                         Array.Copy(AmslerBezierFeldV, AmslerBezierFeldVrA, (UBound(AmslerBezierFeldV, 1) + 1) * (UBound(AmslerBezierFeldV, 1) + 1) * 4)
-                        Array.Copy(scotoma, scotomaRA, UBound(scotoma, 1) + 1)
-                        Array.Copy(scotoma_Meta, scotomaRA_Meta, UBound(scotoma_Meta, 1) + 1)
+                        Array.Copy(scotoma, scotomaRA, scotoma.Length)
+                        Array.Copy(scotoma_Meta, scotomaRA_Meta, scotoma_Meta.Length)
                     End If
                 End If
                 ' Must equal the bytes the loops below write: per eye AnzFelder² cells × 4 points

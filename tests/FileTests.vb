@@ -13,6 +13,7 @@ Public Class FileTests
         Dim f As Form1 = MainForm()
         AmslerBezierFeldH(2, 3, 1) = New Point(11, 22)
         scotoma(0, 0) = 123 : scotoma(0, 2) = 40
+        scotoma(10, 0) = 124 : scotoma(10, 2) = 30 ' the eleventh scotoma
         f.RTB1.Text = "blurred corner"
         f.CheckBox2.Checked = True
         f.cmdSave.PerformClick()
@@ -27,6 +28,7 @@ Public Class FileTests
         f.cmdOpen.PerformClick()
         Assert.Equal(New Point(11, 22), AmslerBezierFeldH(2, 3, 1))
         Assert.Equal(123, scotoma(0, 0))
+        Assert.Equal(124, scotoma(10, 0))
         Assert.Equal("blurred corner", f.RTB1.Text.TrimEnd())
         Assert.True(CurrentInversStateRA)
         Assert.False(HasChanged)
