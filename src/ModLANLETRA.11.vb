@@ -375,6 +375,7 @@ Partial Module ModLANLETRA
                 Next
             End If
         End If
+        mygraphics.ResetTransform()
 
         'manually drawn scotoma
         If bDrawScotom Then
@@ -485,7 +486,7 @@ ErrHandler:
             Case 0
                 frm.lblValues.Text = CalculateAmsler_1(AmslerBezierFeldH,
                                                    AmslerBezierFeldV,
-                                                   scotoma, scotoma_Meta, VA_Result_Scotoma,
+                                                   scotoma, scotomaMeta, VA_Result_Scotoma,
                                                    frm.cbHori.Checked, frm.cbVert.Checked, frm.CheckBox1.Checked,
                                                    onlyCalculation, calcAll, WelchesAuge, ResultString)
                 frm.lblValues.Tag = ResultString
@@ -495,13 +496,13 @@ ErrHandler:
                 ' always gets False.
                 If WelchesAuge = 2 And MetaMarkRA = "+" Then mMetaRA = True
                 If WelchesAuge = 1 And MetaMarkLA = "+" Then mMetaRA = True
-                frm.lblValues.Text = CalculateAmsler_2(AmslerBezierFeldH, AmslerBezierFeldV, scotoma, scotoma_Meta, VA_Result_Scotoma,
+                frm.lblValues.Text = CalculateAmsler_2(AmslerBezierFeldH, AmslerBezierFeldV, scotoma, scotomaMeta, VA_Result_Scotoma,
                                                             frm.cbHori.Checked, frm.cbVert.Checked, mMetaRA,
                                                             onlyCalculation, calcAll, WelchesAuge, ResultString)
                 frm.lblValues.Tag = ResultString
 
             Case Else
-                frm.lblValues.Text = CalculateAmsler_3(AmslerBezierFeldH, AmslerBezierFeldV, scotoma, scotoma_Meta, VA_Result_Scotoma,
+                frm.lblValues.Text = CalculateAmsler_3(AmslerBezierFeldH, AmslerBezierFeldV, scotoma, scotomaMeta, VA_Result_Scotoma,
                                                             frm.cbHori.Checked, frm.cbVert.Checked, False,
                                                             onlyCalculation, calcAll, WelchesAuge, ResultString)
                 frm.lblValues.Tag = ResultString

@@ -214,6 +214,26 @@ Public Class GridInputTests
     End Sub
 
     <Fact>
+    Public Sub TiltedBlindSpotLeavesTheWatermarkUpright()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.CheckBox1.Checked = True
+        AvailFunct(0) = False
+        scotoma(0, 0) = 150 : scotoma(0, 1) = 150 : scotoma(0, 2) = 60 : scotoma(0, 3) = 30
+        f.PicB1.Refresh()
+        Dim upright As Bitmap = CType(Picb1Bitmap.Clone(), Bitmap)
+        scotoma(0, 4) = 90
+        f.PicB1.Refresh()
+        Dim c As Double = 150 * ZoomFaktorAmsler
+        For x As Integer = 0 To upright.Width - 1 Step 3
+            For y As Integer = 0 To upright.Height - 1 Step 3
+                If (x - c) ^ 2 + (y - c) ^ 2 > (40 * ZoomFaktorAmsler) ^ 2 Then Assert.Equal(upright.GetPixel(x, y), Picb1Bitmap.GetPixel(x, y))
+            Next
+        Next
+        CloseMainForm()
+    End Sub
+
+    <Fact>
     Public Sub WithoutLicenceTheIndexIsZeroed()
         StartFresh()
         Dim f As Form1 = MainForm()
