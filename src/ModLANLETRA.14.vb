@@ -241,7 +241,7 @@ fehler:
         End If
 
         'Marker beim kompilieren transformieren
-        If cbMark_CheckState And LastLoadFileFormat < 5 Then Array.Copy(scotoma_Meta, scotoma, UBound(scotoma_Meta, 1) + 1)
+        If cbMark_CheckState And LastLoadFileFormat < 5 Then Array.Copy(scotoma_Meta, scotoma, scotoma_Meta.Length)
 
         Dim i As Integer = 0, j As Integer = 0, k As Integer = 0
         Dim D As Double = 0

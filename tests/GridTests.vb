@@ -234,6 +234,17 @@ Public Class GridInputTests
     End Sub
 
     <Fact>
+    Public Sub OldFormatMarkersInEverySlotBecomeBlindSpots()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        CalcMethod = 1 : LastLoadFileFormat = 4 : MetaMarkRA = "+"
+        scotoma_Meta(12, 0) = 300 : scotoma_Meta(12, 1) = 300 : scotoma_Meta(12, 2) = 200 : scotoma_Meta(12, 3) = 200
+        f.PicB1.Refresh()
+        Assert.Equal(200, scotoma(12, 2))
+        CloseMainForm()
+    End Sub
+
+    <Fact>
     Public Sub WithoutLicenceTheIndexIsZeroed()
         StartFresh()
         Dim f As Form1 = MainForm()
