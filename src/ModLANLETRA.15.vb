@@ -160,6 +160,7 @@ Partial Module ModLANLETRA
                             s = r1.GetRegionScans(mygraphics.Transform)
                             iLines = s.Length
                             If iLines > 0 Then
+                                area = 0
                                 For sc = 0 To UBound(s)
                                     area += s(sc).Height * s(sc).Width  'calculates area of regions
                                 Next

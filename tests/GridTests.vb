@@ -245,6 +245,17 @@ Public Class GridInputTests
     End Sub
 
     <Fact>
+    Public Sub EachOverlapOfTwoBlindSpotsCountsItsOwnArea()
+        StartFresh()
+        MainForm()
+        scotoma(0, 0) = 150 : scotoma(0, 1) = 150 : scotoma(0, 2) = 100 : scotoma(0, 3) = 100
+        scotoma(1, 0) = 150 : scotoma(1, 1) = 150 : scotoma(1, 2) = 100 : scotoma(1, 3) = 100
+        Dim circle As Double = Math.PI * (50 * ZoomFaktorAmsler) ^ 2
+        Assert.InRange(CalcEllipsenAreaIntersection(scotoma, True), 1.9 * circle, 2.1 * circle)
+        CloseMainForm()
+    End Sub
+
+    <Fact>
     Public Sub WithoutLicenceTheIndexIsZeroed()
         StartFresh()
         Dim f As Form1 = MainForm()
