@@ -285,16 +285,16 @@ REM Hier muß entschieden werden, was in die Patientendaten geschrieben wird !
                         ' DontChangeAFeldDim is False.
                         Array.Copy(AmslerBezierFeldH, AmslerBezierFeldHlA, (UBound(AmslerBezierFeldH) + 1) * (UBound(AmslerBezierFeldH) + 1) * 4)
                         Array.Copy(AmslerBezierFeldV, AmslerBezierFeldVlA, (UBound(AmslerBezierFeldV) + 1) * (UBound(AmslerBezierFeldV) + 1) * 4)
-                        Array.Copy(scotoma, scotomaLA, UBound(scotoma) + 1)
-                        Array.Copy(scotoma_Meta, scotomaLA_Meta, UBound(scotoma_Meta) + 1)
+                        Array.Copy(scotoma, scotomaLA, scotoma.Length)
+                        Array.Copy(scotoma_Meta, scotomaLA_Meta, scotoma_Meta.Length)
                     End If
                     If WelchesAuge = 0 Or WelchesAuge = 2 Then 'rechts oder beide
                         Array.Copy(AmslerBezierFeldH, AmslerBezierFeldHrA, (UBound(AmslerBezierFeldH) + 1) * (UBound(AmslerBezierFeldH) + 1) * 4)
                         Array.Copy(AmslerBezierFeldV, AmslerBezierFeldVrA, (UBound(AmslerBezierFeldV) + 1) * (UBound(AmslerBezierFeldV) + 1) * 4)
 
-                        Array.Copy(scotoma, scotomaRA, UBound(scotoma) + 1)
+                        Array.Copy(scotoma, scotomaRA, scotoma.Length)
 
-                        Array.Copy(scotoma_Meta, scotomaRA_Meta, UBound(scotoma_Meta) + 1)
+                        Array.Copy(scotoma_Meta, scotomaRA_Meta, scotoma_Meta.Length)
                     End If
                 End If
             End If

@@ -114,8 +114,10 @@ Public Class GridTests
         f.cmdNull.PerformClick()
         Assert.Equal(before.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
         ClickAt(f, p.X, p.Y + 4)
+        scotomaRA(12, 2) = 40 ' a stored thirteenth mark
         f.NewExamToolStripMenuItem.PerformClick()
         Assert.Equal(before.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
+        Assert.Equal(1, scotomaRA(12, 2))
         Assert.Equal(St(25), f.RTB1.Text)
         CloseMainForm()
     End Sub
