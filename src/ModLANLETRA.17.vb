@@ -453,7 +453,7 @@ errhand:
                     yp > frm.Top + frm.PicB1.Top And
                     yp < frm.Top + frm.PicB1.Height + frm.PicB1.Top) Then
                 ' Alt alone or Shift alone over the grid does nothing.
-                If e.Modifiers = Keys.Menu Or e.Modifiers = Keys.Alt Or e.Modifiers = Keys.ShiftKey Then
+                If e.Modifiers = Keys.Menu Or e.Modifiers = Keys.Alt Or e.Modifiers = Keys.ShiftKey Or e.Modifiers = Keys.Shift Then
                     Exit Sub
                 End If
                 If e.KeyCode = kPageDown Or e.KeyCode = kPageUp Or e.KeyCode = kRight Or e.KeyCode = kLeft Or

@@ -470,7 +470,7 @@ ErrHandler:
         BiggestScreen = GetBiggestScreen(-2, -1)
         WriteLog("ModLANLETRA.calcMainFormSize.New BiggestScreen: " & BiggestScreen, 900, 0, 0, True)
         Dim r As Rectangle = GetWinSizePos("MainWin", "WinSize", "0,0,0,0")
-        If resize Then
+        If Not resize Then
             If r.X <= 0 Or r.Y <= 0 Or r.Height = 0 Or r.Width = 0 Or r.X > System.Windows.Forms.Screen.AllScreens(BiggestScreen).Bounds.Width Or r.Height > System.Windows.Forms.Screen.AllScreens(BiggestScreen).Bounds.Height Then resize = True
         End If
         Dim monRect As Rectangle
