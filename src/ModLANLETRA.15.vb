@@ -167,6 +167,7 @@ Partial Module ModLANLETRA
                                 z_len += area
                                 scotomOverLapCount += 1
                             End If
+                            r1.Dispose() : r2.Dispose()
                         End If
                     End If
                 Next j
