@@ -160,12 +160,14 @@ Partial Module ModLANLETRA
                             s = r1.GetRegionScans(mygraphics.Transform)
                             iLines = s.Length
                             If iLines > 0 Then
+                                area = 0
                                 For sc = 0 To UBound(s)
                                     area += s(sc).Height * s(sc).Width  'calculates area of regions
                                 Next
                                 z_len += area
                                 scotomOverLapCount += 1
                             End If
+                            r1.Dispose() : r2.Dispose()
                         End If
                     End If
                 Next j

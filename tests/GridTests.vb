@@ -114,8 +114,10 @@ Public Class GridTests
         f.cmdNull.PerformClick()
         Assert.Equal(before.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
         ClickAt(f, p.X, p.Y + 4)
+        scotomaRA(12, 2) = 40 ' a stored thirteenth mark
         f.NewExamToolStripMenuItem.PerformClick()
         Assert.Equal(before.Cast(Of Point), AmslerBezierFeldH.Cast(Of Point))
+        Assert.Equal(1, scotomaRA(12, 2))
         Assert.Equal(St(25), f.RTB1.Text)
         CloseMainForm()
     End Sub
@@ -210,6 +212,48 @@ Public Class GridInputTests
         Assert.Equal(130, scotoma_Meta(scotomaCur_Meta, 1), 2)
         WheelAt(f, 220, 130, 120)
         Assert.True(scotoma_Meta(scotomaCur_Meta, 2) > 100)
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub TiltedBlindSpotLeavesTheWatermarkUpright()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        f.CheckBox1.Checked = True
+        AvailFunct(0) = False
+        scotoma(0, 0) = 150 : scotoma(0, 1) = 150 : scotoma(0, 2) = 60 : scotoma(0, 3) = 30
+        f.PicB1.Refresh()
+        Dim upright As Bitmap = CType(Picb1Bitmap.Clone(), Bitmap)
+        scotoma(0, 4) = 90
+        f.PicB1.Refresh()
+        Dim c As Double = 150 * ZoomFaktorAmsler
+        For x As Integer = 0 To upright.Width - 1 Step 3
+            For y As Integer = 0 To upright.Height - 1 Step 3
+                If (x - c) ^ 2 + (y - c) ^ 2 > (40 * ZoomFaktorAmsler) ^ 2 Then Assert.Equal(upright.GetPixel(x, y), Picb1Bitmap.GetPixel(x, y))
+            Next
+        Next
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub OldFormatMarkersInEverySlotBecomeBlindSpots()
+        StartFresh()
+        Dim f As Form1 = MainForm()
+        CalcMethod = 1 : LastLoadFileFormat = 4 : MetaMarkRA = "+"
+        scotoma_Meta(12, 0) = 300 : scotoma_Meta(12, 1) = 300 : scotoma_Meta(12, 2) = 200 : scotoma_Meta(12, 3) = 200
+        f.PicB1.Refresh()
+        Assert.Equal(200, scotoma(12, 2))
+        CloseMainForm()
+    End Sub
+
+    <Fact>
+    Public Sub EachOverlapOfTwoBlindSpotsCountsItsOwnArea()
+        StartFresh()
+        MainForm()
+        scotoma(0, 0) = 150 : scotoma(0, 1) = 150 : scotoma(0, 2) = 100 : scotoma(0, 3) = 100
+        scotoma(1, 0) = 150 : scotoma(1, 1) = 150 : scotoma(1, 2) = 100 : scotoma(1, 3) = 100
+        Dim circle As Double = Math.PI * (50 * ZoomFaktorAmsler) ^ 2
+        Assert.InRange(CalcEllipsenAreaIntersection(scotoma, True), 1.9 * circle, 2.1 * circle)
         CloseMainForm()
     End Sub
 
