@@ -389,13 +389,13 @@ Err_:
             'Aktuelle Bezierfelder für rechtes Auge sichern
             Array.Copy(ModLANLETRA.AmslerBezierFeldH, ModLANLETRA.AmslerBezierFeldHrA, (UBound(ModLANLETRA.AmslerBezierFeldH) + 1) * (UBound(ModLANLETRA.AmslerBezierFeldH) + 1) * 4)
             Array.Copy(ModLANLETRA.AmslerBezierFeldV, ModLANLETRA.AmslerBezierFeldVrA, (UBound(ModLANLETRA.AmslerBezierFeldV) + 1) * (UBound(ModLANLETRA.AmslerBezierFeldV) + 1) * 4)
-            Array.Copy(ModLANLETRA.scotoma, ModLANLETRA.scotomaRA, UBound(ModLANLETRA.scotoma) + 1)
-            Array.Copy(ModLANLETRA.scotoma_Meta, ModLANLETRA.scotomaRA_Meta, UBound(ModLANLETRA.scotoma_Meta) + 1)
+            Array.Copy(ModLANLETRA.scotoma, ModLANLETRA.scotomaRA, ModLANLETRA.scotoma.Length)
+            Array.Copy(ModLANLETRA.scotoma_Meta, ModLANLETRA.scotomaRA_Meta, ModLANLETRA.scotoma_Meta.Length)
             'Bezierfelder für linkes Auge kopieren
             Array.Copy(ModLANLETRA.AmslerBezierFeldHlA, ModLANLETRA.AmslerBezierFeldH, (UBound(ModLANLETRA.AmslerBezierFeldH) + 1) * (UBound(ModLANLETRA.AmslerBezierFeldH) + 1) * 4)
             Array.Copy(ModLANLETRA.AmslerBezierFeldVlA, ModLANLETRA.AmslerBezierFeldV, (UBound(ModLANLETRA.AmslerBezierFeldV) + 1) * (UBound(ModLANLETRA.AmslerBezierFeldV) + 1) * 4)
-            Array.Copy(ModLANLETRA.scotomaLA, ModLANLETRA.scotoma, UBound(ModLANLETRA.scotoma) + 1)
-            Array.Copy(ModLANLETRA.scotomaLA_Meta, ModLANLETRA.scotoma_Meta, UBound(ModLANLETRA.scotoma_Meta) + 1)
+            Array.Copy(ModLANLETRA.scotomaLA, ModLANLETRA.scotoma, ModLANLETRA.scotoma.Length)
+            Array.Copy(ModLANLETRA.scotomaLA_Meta, ModLANLETRA.scotoma_Meta, ModLANLETRA.scotoma_Meta.Length)
             ' During printing the inversion checkbox is left as it is.
             If (Not ModLANLETRA.printActive) Then frm.CheckBox2.Checked = ModLANLETRA.CurrentInversStateLA
         End If
@@ -435,13 +435,13 @@ Err_:
             'Aktuelle Bezierfelder für linkes Auge sichern
             Array.Copy(ModLANLETRA.AmslerBezierFeldH, ModLANLETRA.AmslerBezierFeldHlA, (UBound(ModLANLETRA.AmslerBezierFeldH) + 1) * (UBound(ModLANLETRA.AmslerBezierFeldH) + 1) * 4)
             Array.Copy(ModLANLETRA.AmslerBezierFeldV, ModLANLETRA.AmslerBezierFeldVlA, (UBound(ModLANLETRA.AmslerBezierFeldV) + 1) * (UBound(ModLANLETRA.AmslerBezierFeldV) + 1) * 4)
-            Array.Copy(ModLANLETRA.scotoma, ModLANLETRA.scotomaLA, UBound(ModLANLETRA.scotoma) + 1)
-            Array.Copy(ModLANLETRA.scotoma_Meta, ModLANLETRA.scotomaLA_Meta, UBound(ModLANLETRA.scotoma_Meta) + 1)
+            Array.Copy(ModLANLETRA.scotoma, ModLANLETRA.scotomaLA, ModLANLETRA.scotoma.Length)
+            Array.Copy(ModLANLETRA.scotoma_Meta, ModLANLETRA.scotomaLA_Meta, ModLANLETRA.scotoma_Meta.Length)
             'Bezierfelder für rechtes Auge kopieren
             Array.Copy(ModLANLETRA.AmslerBezierFeldHrA, ModLANLETRA.AmslerBezierFeldH, (UBound(ModLANLETRA.AmslerBezierFeldH) + 1) * (UBound(ModLANLETRA.AmslerBezierFeldH) + 1) * 4)
             Array.Copy(ModLANLETRA.AmslerBezierFeldVrA, ModLANLETRA.AmslerBezierFeldV, (UBound(ModLANLETRA.AmslerBezierFeldV) + 1) * (UBound(ModLANLETRA.AmslerBezierFeldV) + 1) * 4)
-            Array.Copy(ModLANLETRA.scotomaRA, ModLANLETRA.scotoma, UBound(ModLANLETRA.scotoma) + 1)
-            Array.Copy(ModLANLETRA.scotomaRA_Meta, ModLANLETRA.scotoma_Meta, UBound(ModLANLETRA.scotoma_Meta) + 1)
+            Array.Copy(ModLANLETRA.scotomaRA, ModLANLETRA.scotoma, ModLANLETRA.scotoma.Length)
+            Array.Copy(ModLANLETRA.scotomaRA_Meta, ModLANLETRA.scotoma_Meta, ModLANLETRA.scotoma_Meta.Length)
             If (Not ModLANLETRA.printActive) Then frm.CheckBox2.Checked = ModLANLETRA.CurrentInversStateRA
         End If
         If (frm.RA.Checked) Then

@@ -72,11 +72,14 @@ Public Class GridTests
         StartFresh()
         Dim f As Form1 = MainForm()
         AmslerBezierFeldH(1, 1, 1) = New Point(7, 9)
+        scotoma(10, 0) = 124 : scotoma(10, 2) = 30 ' the eleventh scotoma
         f.LA.Checked = True
         Assert.Equal(New Point(7, 9), AmslerBezierFeldHrA(1, 1, 1))
         Assert.NotEqual(New Point(7, 9), AmslerBezierFeldH(1, 1, 1))
+        Assert.NotEqual(124, scotoma(10, 0))
         f.RA.Checked = True
         Assert.Equal(New Point(7, 9), AmslerBezierFeldH(1, 1, 1))
+        Assert.Equal(124, scotoma(10, 0))
         CloseMainForm()
     End Sub
 
