@@ -109,9 +109,9 @@ L0:
                 If Val_(ss, True, True, False) > 0 Then
                     x = GetMasterData(ss, "", "")
                     If Not x.deleted Then
-                        ' Re-reads the record through the name lookup, so the result carries
-                        ' whatever KdNr that lookup gives for these names.
-                        x = GetMasterData("", x.NachName, x.Vorname)
+                        ' Re-reads the record by its own number, so a customer whose names are
+                        ' shared or not in the key list is listed as itself.
+                        x = GetMasterData(ss, "", "")
                         Sss(idx) = x
                         idx += 1
                         ReDim Preserve Sss(idx)

@@ -230,7 +230,7 @@ Public Class FileTests
     End Sub
 
     <Fact>
-    Public Sub PatientListAddsAStoredNameThatBeginsAListedOne()
+    Public Sub PatientListsHoldEveryStoredPatient()
         StartFresh()
         SaveMasterData(New StammPatDataStrk With {.NachName = "Doe", .Vorname = "Jan"})
         SaveMasterData(New StammPatDataStrk With {.NachName = "Roe", .Vorname = "Max"})
@@ -238,6 +238,8 @@ Public Class FileTests
         tv.Nodes.Add(getName("Doe", "Janet"))
         addPatfromTree(cmb, tv, New ToolStripProgressBar)
         Assert.Contains(getName("Doe", "Jan"), cmb.Items.Cast(Of String))
+        SaveMasterData(New StammPatDataStrk With {.KdNr = "2000", .NachName = "Doe", .Vorname = "Jan"}) ' another Jan Doe
+        Assert.Contains("2000", GetAllMasterdata(10, True).Select(Function(x) x.KdNr))
     End Sub
 
     <Fact>
