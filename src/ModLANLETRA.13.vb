@@ -425,6 +425,8 @@ L0:
                         If PosInsideEllipse(MouseX, MouseY, scotoma(i, 0), scotoma(i, 1), scotoma(i, 2), scotoma(i, 3), scotoma(i, 4)) Then
                             Ws = i
                             fz_wdh = fz
+                        Else
+                            Ws = -1
                         End If
                     End If
                 End If
