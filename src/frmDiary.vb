@@ -39,7 +39,6 @@ Public Class frmDiary
         Dim i As Integer
         Dim j As Integer = 0
         Dim n As Integer
-        Dim k As Integer
         Dim lby As Integer = 0
         Dim tby As Integer = 0
         Dim impy As Integer = 0

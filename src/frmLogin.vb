@@ -2,7 +2,6 @@ Public Class frmLogin
     Private hp As New HelpProvider
     Public Sub New()
 
-        Dim indx As Integer = 0
         TempDir = GetTempDir
         tmpPwdFile = TempDir & "~pwd.txt"
 
@@ -150,7 +149,6 @@ Public Class frmLogin
         '   Passwort Qualitäts-Prüfung
         '
         Dim passwordQuality As Integer = MussLTInt(MussGTInt(crypt.PassQuality(PasswordTextBox2.Text) * 1, 1), 100)
-        Dim PWcolor As Color = Color.Red
 
         If PasswordTextBox2.Text.Length > 0 Then
             If passwordQuality < 33 Then
@@ -178,7 +176,6 @@ Public Class frmLogin
         '   Passwort Qualitäts-Prüfung
         '
         Dim passwordQuality As Integer = MussLTInt(MussGTInt(crypt.PassQuality(PasswordTextBox.Text) * 1, 1), 100)
-        Dim PWcolor As Color = Color.Red
 
         If PasswordTextBox.Text.Length > 0 Then
             If passwordQuality < 33 Then
