@@ -4,7 +4,6 @@ Imports System.Drawing.Imaging
 Imports System.Threading
 
 Partial Public Class Form1
-    Inherits System.Windows.Forms.Form
 
     Friend WithEvents AutoLoginToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents Timer5min As System.Windows.Forms.Timer

@@ -1,5 +1,4 @@
 Partial Public Class Form1
-    Inherits System.Windows.Forms.Form
 
     Friend WithEvents SpeichernToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents AnzeigenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem

@@ -8,7 +8,6 @@ Imports System.Web
 Imports System.Drawing.Drawing2D
 
 Partial Public Class Form1
-    Inherits System.Windows.Forms.Form
 
     Dim MsgBoxO As Form
     Public Patienten() As String = {}
