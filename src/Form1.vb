@@ -2,7 +2,6 @@ Imports Mellano
 Imports System.Math
 Imports System.Security
 Imports System.IO.Compression
-Imports System.Drawing
 Imports System.Runtime.InteropServices.Marshal
 Imports System.Web
 Imports System.Drawing.Drawing2D
