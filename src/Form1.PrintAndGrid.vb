@@ -170,19 +170,19 @@ Partial Public Class Form1
 
             ' The picture is repainted for this page's eye and mode before it is drawn.
             PicB1.Refresh()
-            Dim DefaultFocusThx As Boolean
+            Dim calcAll As Boolean
             e.HasMorePages = True
-            DefaultFocusThx = False
+            calcAll = False
             Select Case Printer_AktPage
                 Case 1, 2, 3, 4
                     Select Case CalcMethod
                         Case Is = 0
-                            CalcResult = ModLANLETRA.CalculateAmsler_1(ModLANLETRA.AmslerBezierFeldH, ModLANLETRA.AmslerBezierFeldV, scotoma, scotoma_Meta, "", cbHori.Checked, cbVert.Checked, CheckBox1.Checked, True, DefaultFocusThx, Printer_AktPage, ScotomaTitle)
+                            CalcResult = ModLANLETRA.CalculateAmsler_1(ModLANLETRA.AmslerBezierFeldH, ModLANLETRA.AmslerBezierFeldV, scotoma, scotoma_Meta, "", cbHori.Checked, cbVert.Checked, CheckBox1.Checked, True, calcAll, Printer_AktPage, ScotomaTitle)
                         Case Is = 1
-                            CalcResult = ModLANLETRA.CalculateAmsler_2(ModLANLETRA.AmslerBezierFeldH, ModLANLETRA.AmslerBezierFeldV, scotoma, scotoma_Meta, "", cbHori.Checked, cbVert.Checked, CheckBox1.Checked, True, DefaultFocusThx, Printer_AktPage, ScotomaTitle)
+                            CalcResult = ModLANLETRA.CalculateAmsler_2(ModLANLETRA.AmslerBezierFeldH, ModLANLETRA.AmslerBezierFeldV, scotoma, scotoma_Meta, "", cbHori.Checked, cbVert.Checked, CheckBox1.Checked, True, calcAll, Printer_AktPage, ScotomaTitle)
 
                         Case Else
-                            CalcResult = ModLANLETRA.CalculateAmsler_3(ModLANLETRA.AmslerBezierFeldH, ModLANLETRA.AmslerBezierFeldV, scotoma, scotoma_Meta, "", cbHori.Checked, cbVert.Checked, CheckBox1.Checked, False, DefaultFocusThx, Printer_AktPage, ScotomaTitle)
+                            CalcResult = ModLANLETRA.CalculateAmsler_3(ModLANLETRA.AmslerBezierFeldH, ModLANLETRA.AmslerBezierFeldV, scotoma, scotoma_Meta, "", cbHori.Checked, cbVert.Checked, CheckBox1.Checked, False, calcAll, Printer_AktPage, ScotomaTitle)
                     End Select
 
                     ' The title is cut after the "®" sign. InStr returns 0 when that sign is
@@ -204,9 +204,8 @@ Partial Public Class Form1
 
                     borderY1 = borderY1 + 45
 
-                    ' Extra vertical space is left when DefaultFocusThx is True after the
-                    ' calculation.
-                    If DefaultFocusThx Then
+                    ' Extra vertical space is left when calcAll is set.
+                    If calcAll Then
                         borderY1 = borderY1 + 115
                     End If
                     Dim tRTBtext As String
