@@ -269,7 +269,7 @@ Err:
         If CBool(ReadFromIniFile(iniFile, "System", "MyMailHostChecked", "false", IniRetVal.Logisch)) = True Then
 
             objfrmNotepad = New frmNotepad
-            objfrmNotepad.NotepadUse = 99
+            objfrmNotepad.NotepadUse = NotePadUses.InputBox
             objfrmNotepad.NotepadText = St(177)
             objfrmNotepad.NotepadbtnOKtxt = St(194)
             objfrmNotepad.ShowDialog()
