@@ -99,7 +99,7 @@ Partial Public Class Form1
 
             ' The centre of the printable area: 100 + 650 / 2 = 425. Titles are placed
             ' relative to this point.
-            BildAbstandsBreite = PrintDocument1.PrinterSettings.DefaultPageSettings.Margins.Left + Int(iScreenWidth) / 2
+            BildAbstandsBreite = PrintDocument1.PrinterSettings.DefaultPageSettings.Margins.Left + iScreenWidth / 2
 
             borderX1 = BildAbstandsBreite
 
