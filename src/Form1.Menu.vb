@@ -320,15 +320,12 @@ Err:
 
 
     Private Sub DownloadManualToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DownloadManualToolStripMenuItem.Click
-        Dim filename As String
         If clsNetwork.AvailInternetSync(True) = True Then
             Dim osWeb As New System.Net.WebClient()
 
             ScreenMousePointer(Me, MousePointer.hourglass)
 
-            filename = setupLocation & "LANLETRA-Standard" & help_ext & ".pdf"
-
-            frmDownloadFile.DownloadFileURL = filename
+            frmDownloadFile.DownloadFileURL = setupLocation & "LANLETRA-Standard" & help_ext & ".pdf"
             frmDownloadFile.CheckSignatur = False
             frmDownloadFile.startProcessAfterDownload = True
             frmDownloadFile.Show()

@@ -313,10 +313,7 @@ Err_:       WriteLog("Form1.PrintDocument1_PrintPage: " & Err.Description, logmo
                 End With
             Else
 
-                Dim ExistPrinter As Boolean
-                ExistPrinter = SelPrinterExist(SelPrinter)
-
-                If ExistPrinter Then
+                If SelPrinterExist(SelPrinter) Then
                     With PrintDocument1
                         If Len(SelPrinter) > 0 Then
                             .PrinterSettings.PrinterName = SelPrinter

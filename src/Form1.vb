@@ -198,8 +198,7 @@ Err_handler:
                 End If
             Case Else
                 ' All other keys are handed on with the current cursor position.
-                Dim loc As Point = Control.MousePosition
-                Form1__KeyUp(Me, sender, e, loc, Me)
+                Form1__KeyUp(Me, sender, e, Control.MousePosition, Me)
         End Select
     End Sub
     Public Sub ShowFlickerFile()
