@@ -1,5 +1,4 @@
 Partial Public Class Form1
-    Inherits System.Windows.Forms.Form
 
     Friend WithEvents SpeichernToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents AnzeigenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
@@ -270,7 +269,7 @@ Err:
         If CBool(ReadFromIniFile(iniFile, "System", "MyMailHostChecked", "false", IniRetVal.Logisch)) = True Then
 
             objfrmNotepad = New frmNotepad
-            objfrmNotepad.NotepadUse = 99
+            objfrmNotepad.NotepadUse = NotePadUses.InputBox
             objfrmNotepad.NotepadText = St(177)
             objfrmNotepad.NotepadbtnOKtxt = St(194)
             objfrmNotepad.ShowDialog()
@@ -321,15 +320,12 @@ Err:
 
 
     Private Sub DownloadManualToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DownloadManualToolStripMenuItem.Click
-        Dim filename As String
         If clsNetwork.AvailInternetSync(True) = True Then
             Dim osWeb As New System.Net.WebClient()
 
             ScreenMousePointer(Me, MousePointer.hourglass)
 
-            filename = setupLocation & "LANLETRA-Standard" & help_ext & ".pdf"
-
-            frmDownloadFile.DownloadFileURL = filename
+            frmDownloadFile.DownloadFileURL = setupLocation & "LANLETRA-Standard" & help_ext & ".pdf"
             frmDownloadFile.CheckSignatur = False
             frmDownloadFile.startProcessAfterDownload = True
             frmDownloadFile.Show()

@@ -2,13 +2,11 @@ Imports Mellano
 Imports System.Math
 Imports System.Security
 Imports System.IO.Compression
-Imports System.Drawing
 Imports System.Runtime.InteropServices.Marshal
 Imports System.Web
 Imports System.Drawing.Drawing2D
 
 Partial Public Class Form1
-    Inherits System.Windows.Forms.Form
 
     Dim MsgBoxO As Form
     Public Patienten() As String = {}
@@ -200,8 +198,7 @@ Err_handler:
                 End If
             Case Else
                 ' All other keys are handed on with the current cursor position.
-                Dim loc As Point = Control.MousePosition
-                Form1__KeyUp(Me, sender, e, loc, Me)
+                Form1__KeyUp(Me, sender, e, Control.MousePosition, Me)
         End Select
     End Sub
     Public Sub ShowFlickerFile()
