@@ -447,12 +447,12 @@ ErrExit:
                 Dim conversion As Single = 25.4
                 ' GDI indices: 8 is HORZRES (pixels), 10 is VERTRES, and 4 and 6 are HORZSIZE and
                 ' VERTSIZE in millimetres.
-                Dim monitorWidth As Single = Convert.ToSingle(GetDeviceCaps(screen_hDC, 8))
+                Dim monitorWidth As Single = Convert.ToSingle(GetDeviceCaps(screen_hDC, HORZRES))
                 Dim monitorHeight As Single = Convert.ToSingle(GetDeviceCaps(screen_hDC, VERTRES))
 
                 ' Convert millimeters to inches (1 inch is 25.4 mm)
-                Dim monitorWidthInch As Single = Convert.ToSingle(GetDeviceCaps(screen_hDC, 4)) / conversion
-                Dim monitorHeightInch As Single = Convert.ToSingle(GetDeviceCaps(screen_hDC, 6)) / conversion
+                Dim monitorWidthInch As Single = Convert.ToSingle(GetDeviceCaps(screen_hDC, HORZSIZE)) / conversion
+                Dim monitorHeightInch As Single = Convert.ToSingle(GetDeviceCaps(screen_hDC, VERTSIZE)) / conversion
                 graphics.ReleaseHdc(screen_hDC)
 
                 ' For example, 1920 px across 527 mm gives 527 / 25.4 = 20.75 in, or about 92.5
