@@ -9,7 +9,7 @@ Partial Module ModLANLETRA
         On Error GoTo ErrExit
         Dim i As Integer = 0
         Dim tmpstr As String = ""
-        Dim tmptmp2 As String = ""
+        Dim encstr As String = ""
 
         Dim mycrypt As New clsCrypto
 
@@ -36,24 +36,24 @@ Partial Module ModLANLETRA
                         ' record. Each value is encrypted separately and written as a
                         ' length-prefixed string, so any reader must follow the same order.
                         .Write(clsCrypto.EncryptAESString2String(TView(i).PatKey, aesKey))
-                        tmptmp2 = clsCrypto.EncryptAESString2String(CStr(TView(i).MessDate), aesKey)
-                        .Write(tmptmp2)
+                        encstr = clsCrypto.EncryptAESString2String(CStr(TView(i).MessDate), aesKey)
+                        .Write(encstr)
                         ' Eye and the six measurement values are joined with dataDelim and
                         ' encrypted as one string, so they take a single slot in the record.
-                        tmpstr = CShort(TView(i).Eye) & dataDelim & TView(i).MetaGes & dataDelim & TView(i).MetaD &
+                        tmpstr = TView(i).Eye & dataDelim & TView(i).MetaGes & dataDelim & TView(i).MetaD &
                             dataDelim & TView(i).MetaE & dataDelim & TView(i).MetaA & dataDelim &
                             TView(i).Scotom & dataDelim & TView(i).Spacing
-                        tmptmp2 = clsCrypto.EncryptAESString2String(tmpstr, aesKey)
-                        .Write(tmptmp2)
+                        encstr = clsCrypto.EncryptAESString2String(tmpstr, aesKey)
+                        .Write(encstr)
 
-                        tmptmp2 = clsCrypto.EncryptAESString2String(TView(i).FileName, aesKey)
-                        .Write(tmptmp2)
-                        tmptmp2 = clsCrypto.EncryptAESString2String(TView(i).Remark, aesKey)
-                        .Write(tmptmp2)
-                        tmptmp2 = clsCrypto.EncryptAESString2String(TView(i).PatName, aesKey)
-                        .Write(tmptmp2)
-                        tmptmp2 = clsCrypto.EncryptAESString2String(TView(i).PatVorname, aesKey)
-                        .Write(tmptmp2)
+                        encstr = clsCrypto.EncryptAESString2String(TView(i).FileName, aesKey)
+                        .Write(encstr)
+                        encstr = clsCrypto.EncryptAESString2String(TView(i).Remark, aesKey)
+                        .Write(encstr)
+                        encstr = clsCrypto.EncryptAESString2String(TView(i).PatName, aesKey)
+                        .Write(encstr)
+                        encstr = clsCrypto.EncryptAESString2String(TView(i).PatVorname, aesKey)
+                        .Write(encstr)
 
                     End With
                 End If
