@@ -680,9 +680,9 @@ Partial Module ModLANLETRA
                                 .PatName = tviewrec.PatName
                                 .PatVorname = tviewrec.PatVorname
                             End With
-                            ' Grows the array by VERTRES slots once the current slot is the last
+                            ' Grows the array by 10 slots once the current slot is the last
                             ' one, so the next record always has room.
-                            If itmp >= UBound(TView) Then ReDim Preserve TView(itmp + VERTRES)
+                            If itmp >= UBound(TView) Then ReDim Preserve TView(itmp + 10)
                             itmp = itmp + 1
 
                         End If

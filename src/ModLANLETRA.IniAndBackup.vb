@@ -312,7 +312,7 @@ Fehler:
             DataFileTitle = AddSlash(PutPath) & DataFileTitle
 
             ScreenMousePointer(frm, MousePointer.hourglass)
-            Names = GetSubFiles(MyDocFolder, "*.*", VERTRES, True)
+            Names = GetSubFiles(MyDocFolder, "*.*", 10, True)
             For i = 0 To UBound(Names)
                 ' A file that cannot be unlocked is logged and its entry emptied rather than
                 ' removed, so the array length stays the same.
@@ -330,7 +330,7 @@ Fehler:
             If MyDocFolder <> MyDocFolderLocal Then
                 SysFileTitle = AddSlash(PutPath) & SysFileTitle
 
-                Names = GetSubFiles(MyDocFolderLocal, "*.*", VERTRES, True)
+                Names = GetSubFiles(MyDocFolderLocal, "*.*", 10, True)
                 addFilesToArchiv(SysFileTitle, Names, frm.ToolStripProgressBar1)
             End If
 
