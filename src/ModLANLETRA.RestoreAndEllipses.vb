@@ -94,8 +94,8 @@ Partial Module ModLANLETRA
     Public Sub calcEllipse(ByRef scotoma(,) As Integer, ByVal ScotomaCur As Integer)
         Dim RadiusArray() As Integer
         Dim i, allcount, hilf, tpunkt As Integer
-        Dim scoRadius, scoMittelWinkel, hipoMax, hipoMin, kathAdj, kathOpp, MaxKathAdja, MaxKathOppo, MinKath, hilf2 As Integer
-        Dim ptHighY, ptHighX, ptMinX, ptMinY, ptMaxXMinX, ptMaxYMinY As Point
+        Dim scoRadius, scoMittelWinkel, minY, minX, maxX, maxY, MaxKathAdja, MaxKathOppo, MinKath, hilf2 As Integer
+        Dim ptMinX, ptMinY, ptMaxX, ptMaxY, ptMaxXMinX, ptMaxYMinY As Point
         On Error GoTo ErrorHandler
         WriteLog("Do calcEllipse", 1100, 0, 0, True)
         i = 0
@@ -103,10 +103,10 @@ Partial Module ModLANLETRA
         ReDim RadiusArray(iDrawScotomCount)
         allcount = Math.Round(iDrawScotomCount / 2, 0)
         tpunkt = 0
-        hipoMin = 99999
-        kathAdj = 0
-        hipoMax = 99999
-        kathOpp = 0
+        minX = 99999
+        maxX = 0
+        minY = 99999
+        maxY = 0
         MaxKathAdja = 99999
         MaxKathOppo = 99999
         scoRadius = 0
@@ -122,41 +122,41 @@ Partial Module ModLANLETRA
         scotmanuell(iDrawScotomCount).Y = scotmanuell(0).Y
         For i = 0 To iDrawScotomCount Step 1
             ' A coordinate of 0 counts as unset and is never taken as an extreme.
-            If scotmanuell(i).X < hipoMin And scotmanuell(i).X <> 0 Then
-                hipoMin = scotmanuell(i).X
-                ptHighY.X = scotmanuell(i).X
-                ptHighY.Y = scotmanuell(i).Y
-            End If
-            If scotmanuell(i).Y < hipoMax And scotmanuell(i).Y <> 0 Then
-                hipoMax = scotmanuell(i).Y
-                ptHighX.X = scotmanuell(i).X
-                ptHighX.Y = scotmanuell(i).Y
-            End If
-            If scotmanuell(i).X > kathAdj And scotmanuell(i).X <> 0 Then
-                kathAdj = scotmanuell(i).X
+            If scotmanuell(i).X < minX And scotmanuell(i).X <> 0 Then
+                minX = scotmanuell(i).X
                 ptMinX.X = scotmanuell(i).X
                 ptMinX.Y = scotmanuell(i).Y
             End If
-            If scotmanuell(i).Y > kathOpp And scotmanuell(i).Y <> 0 Then
-                kathOpp = scotmanuell(i).Y
+            If scotmanuell(i).Y < minY And scotmanuell(i).Y <> 0 Then
+                minY = scotmanuell(i).Y
                 ptMinY.X = scotmanuell(i).X
                 ptMinY.Y = scotmanuell(i).Y
+            End If
+            If scotmanuell(i).X > maxX And scotmanuell(i).X <> 0 Then
+                maxX = scotmanuell(i).X
+                ptMaxX.X = scotmanuell(i).X
+                ptMaxX.Y = scotmanuell(i).Y
+            End If
+            If scotmanuell(i).Y > maxY And scotmanuell(i).Y <> 0 Then
+                maxY = scotmanuell(i).Y
+                ptMaxY.X = scotmanuell(i).X
+                ptMaxY.Y = scotmanuell(i).Y
             End If
             RadiusArray(i) = Math.Sqrt(scotmanuell(i).X * scotmanuell(i).X + scotmanuell(i).Y * scotmanuell(i).Y)
         Next
         ' If both points share an X value the quotient is infinite (90°), or NaN when Y also
         ' matches; NaN fails the Integer conversion and Resume Next leaves hilf at 0.
-        hilf = 180 / Math.PI * Math.Atan((ptMinX.Y - ptHighY.Y) / (ptMinX.X - ptHighY.X))
-        hilf2 = 180 / Math.PI * Math.Atan((ptMinY.X - ptHighX.X) / (ptMinY.Y - ptHighX.Y))
+        hilf = 180 / Math.PI * Math.Atan((ptMaxX.Y - ptMinX.Y) / (ptMaxX.X - ptMinX.X))
+        hilf2 = 180 / Math.PI * Math.Atan((ptMaxY.X - ptMinY.X) / (ptMaxY.Y - ptMinY.Y))
         ' Column 4 holds the tilt in degrees, the mean of the left-to-right slope and the
         ' top-to-bottom slope.
         scotoma(ScotomaCur, 4) = (hilf + hilf2) / 2
         ' Columns 0 and 1 are the box centre, 2 and 3 its width and height. Example: X from 100 to
         ' 160 gives centre 130 and width 60.
-        scotoma(ScotomaCur, 0) = hipoMin + (kathAdj - hipoMin) / 2
-        scotoma(ScotomaCur, 1) = hipoMax + (kathOpp - hipoMax) / 2
-        scotoma(ScotomaCur, 2) = kathAdj - hipoMin
-        scotoma(ScotomaCur, 3) = kathOpp - hipoMax
+        scotoma(ScotomaCur, 0) = minX + (maxX - minX) / 2
+        scotoma(ScotomaCur, 1) = minY + (maxY - minY) / 2
+        scotoma(ScotomaCur, 2) = maxX - minX
+        scotoma(ScotomaCur, 3) = maxY - minY
         ' Width and height come from the axis-aligned box, so both are shortened by the cosine of
         ' the tilt. Example: width 60 at 20° gives about 56.
         scotoma(ScotomaCur, 2) = Math.Cos((scotoma(ScotomaCur, 4) * Math.PI / 180)) * scotoma(ScotomaCur, 2)
