@@ -9,7 +9,7 @@ Partial Module ModLANLETRA
         On Error GoTo ErrExit
         Dim i As Integer = 0
         Dim tmpstr As String = ""
-        Dim tmptmp2 As String = ""
+        Dim encstr As String = ""
 
         Dim mycrypt As New clsCrypto
 
@@ -36,24 +36,24 @@ Partial Module ModLANLETRA
                         ' record. Each value is encrypted separately and written as a
                         ' length-prefixed string, so any reader must follow the same order.
                         .Write(clsCrypto.EncryptAESString2String(TView(i).PatKey, aesKey))
-                        tmptmp2 = clsCrypto.EncryptAESString2String(CStr(TView(i).MessDate), aesKey)
-                        .Write(tmptmp2)
+                        encstr = clsCrypto.EncryptAESString2String(CStr(TView(i).MessDate), aesKey)
+                        .Write(encstr)
                         ' Eye and the six measurement values are joined with dataDelim and
                         ' encrypted as one string, so they take a single slot in the record.
-                        tmpstr = CShort(TView(i).Eye) & dataDelim & TView(i).MetaGes & dataDelim & TView(i).MetaD &
+                        tmpstr = TView(i).Eye & dataDelim & TView(i).MetaGes & dataDelim & TView(i).MetaD &
                             dataDelim & TView(i).MetaE & dataDelim & TView(i).MetaA & dataDelim &
                             TView(i).Scotom & dataDelim & TView(i).Spacing
-                        tmptmp2 = clsCrypto.EncryptAESString2String(tmpstr, aesKey)
-                        .Write(tmptmp2)
+                        encstr = clsCrypto.EncryptAESString2String(tmpstr, aesKey)
+                        .Write(encstr)
 
-                        tmptmp2 = clsCrypto.EncryptAESString2String(TView(i).FileName, aesKey)
-                        .Write(tmptmp2)
-                        tmptmp2 = clsCrypto.EncryptAESString2String(TView(i).Remark, aesKey)
-                        .Write(tmptmp2)
-                        tmptmp2 = clsCrypto.EncryptAESString2String(TView(i).PatName, aesKey)
-                        .Write(tmptmp2)
-                        tmptmp2 = clsCrypto.EncryptAESString2String(TView(i).PatVorname, aesKey)
-                        .Write(tmptmp2)
+                        encstr = clsCrypto.EncryptAESString2String(TView(i).FileName, aesKey)
+                        .Write(encstr)
+                        encstr = clsCrypto.EncryptAESString2String(TView(i).Remark, aesKey)
+                        .Write(encstr)
+                        encstr = clsCrypto.EncryptAESString2String(TView(i).PatName, aesKey)
+                        .Write(encstr)
+                        encstr = clsCrypto.EncryptAESString2String(TView(i).PatVorname, aesKey)
+                        .Write(encstr)
 
                     End With
                 End If
@@ -447,12 +447,12 @@ ErrExit:
                 Dim conversion As Single = 25.4
                 ' GDI indices: 8 is HORZRES (pixels), 10 is VERTRES, and 4 and 6 are HORZSIZE and
                 ' VERTSIZE in millimetres.
-                Dim monitorWidth As Single = Convert.ToSingle(GetDeviceCaps(screen_hDC, 8))
+                Dim monitorWidth As Single = Convert.ToSingle(GetDeviceCaps(screen_hDC, HORZRES))
                 Dim monitorHeight As Single = Convert.ToSingle(GetDeviceCaps(screen_hDC, VERTRES))
 
                 ' Convert millimeters to inches (1 inch is 25.4 mm)
-                Dim monitorWidthInch As Single = Convert.ToSingle(GetDeviceCaps(screen_hDC, 4)) / conversion
-                Dim monitorHeightInch As Single = Convert.ToSingle(GetDeviceCaps(screen_hDC, 6)) / conversion
+                Dim monitorWidthInch As Single = Convert.ToSingle(GetDeviceCaps(screen_hDC, HORZSIZE)) / conversion
+                Dim monitorHeightInch As Single = Convert.ToSingle(GetDeviceCaps(screen_hDC, VERTSIZE)) / conversion
                 graphics.ReleaseHdc(screen_hDC)
 
                 ' For example, 1920 px across 527 mm gives 527 / 25.4 = 20.75 in, or about 92.5
