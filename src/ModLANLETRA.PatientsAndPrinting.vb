@@ -1,5 +1,4 @@
 Imports System.Drawing.Drawing2D
-Imports System.Drawing
 Imports System.Drawing.Printing
 Imports System.IO
 Imports System.Text
