@@ -16,7 +16,7 @@ Partial Module ModLANLETRA
         Dim keyBytes() As Byte
         Dim encStr As String
         Dim PassPhrase As String = ""
-        Dim t2 As String = ""
+        Dim encSessionStr As String = ""
         Dim adverseContr As String = ""
         Dim encBytesLen As Integer = 0
         Dim encSource As Integer = 0
@@ -25,7 +25,7 @@ Partial Module ModLANLETRA
         Dim decrStr As String
         Dim decBytes() As Byte = Nothing
         Dim dlgOpenFile As New OpenFileDialog
-        Dim myAESKeyWLen As Integer = 0
+        Dim gridCount As Integer = 0
         Dim FCreatedTime, FAccessTime, FModTime As Date
         Dim Origin As String = ""
         Dim encDataLen As Integer = 0
@@ -62,11 +62,11 @@ Partial Module ModLANLETRA
                     ReDim encSession(encBytesLen - RSAStart)
                     encBytesLen = encBytesLen - RSAStart + 1
                     Array.Copy(s, RSAStart, encSession, 0, encBytesLen)
-                    t2 = ByteArray2TextString(encSession, 1, CodePages._Default)
+                    encSessionStr = ByteArray2TextString(encSession, 1, CodePages._Default)
                     ' Base64 pads with at most two "=", so a triple "=" is cut to two before the
                     ' block is handed to RSA decryption.
-                    t2 = Replace(t2, "===", "==")
-                    PassPhrase = crypt.RSADecryptMessage(t2, decrStr, clsCrypto.EncFromOS.Java)
+                    encSessionStr = Replace(encSessionStr, "===", "==")
+                    PassPhrase = crypt.RSADecryptMessage(encSessionStr, decrStr, clsCrypto.EncFromOS.Java)
                     If PassPhrase.Length > 0 Then
                         b1 = GetFileBinary(FiNa)
                         ' EncFrom picks how many bytes sit between the AES part and the RSA block:
@@ -82,18 +82,18 @@ Partial Module ModLANLETRA
                         End If
                         If Not IsNothing(decBytes) Then
                             ' Bytes 3 and 4 are two characters read by cvtHex2Dec into
-                            ' myAESKeyWLen, which sizes the leading data that is skipped below.
-                            myAESKeyWLen = CInt(cvtHex2Dec(Chr(decBytes(3)) & Chr(decBytes(4))))
+                            ' gridCount, which sizes the leading data that is skipped below.
+                            gridCount = CInt(cvtHex2Dec(Chr(decBytes(3)) & Chr(decBytes(4))))
                             If (Chr(decBytes(2)).ToString = "4" Or Chr(decBytes(2)).ToString = "5") Then
                                 ReDim b1(decBytes.Length - 6)
                                 Array.Copy(decBytes, 5, b1, 0, decBytes.Length - 5)
-                                ' For example, with myAESKeyWLen 16 this is 6432 + 16*16*64 + 16 =
+                                ' For example, with gridCount 16 this is 6432 + 16*16*64 + 16 =
                                 ' 22832. Types "6" and "7" add a further 40 * scotomaMax.
-                                encDataLen = (6432 + myAESKeyWLen * myAESKeyWLen * 4 * 2 * 4 * 2 + 16)
+                                encDataLen = (6432 + gridCount * gridCount * 4 * 2 * 4 * 2 + 16)
                             ElseIf (Chr(decBytes(2)).ToString = "6" Or Chr(decBytes(2)).ToString = "7") Then
                                 ReDim b1(decBytes.Length - 6)
                                 Array.Copy(decBytes, 5, b1, 0, decBytes.Length - 5)
-                                encDataLen = (6432 + myAESKeyWLen * myAESKeyWLen * 4 * 2 * 4 * 2 + 16 + 20 * scotomaMax * 2)
+                                encDataLen = (6432 + gridCount * gridCount * 4 * 2 * 4 * 2 + 16 + 20 * scotomaMax * 2)
                             Else
                                 ' Other types have only a 3-byte header. encDataLen stays 0, so
                                 ' nothing is skipped before the Base64 part.
