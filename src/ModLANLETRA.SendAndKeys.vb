@@ -86,14 +86,14 @@ Partial Module ModLANLETRA
                         SavePwd(apfile, puk1, tmp1)
 
                         ' now assemble files
-                        Dim bool1 As Boolean
+                        Dim assembled As Boolean
 
                         ' The encrypted measurement and the wrapped password are merged into one
                         ' .RSA file. Only on success are both parts deleted, so the bundle is the
                         ' only file left to send.
-                        bool1 = AssembleFiles(babyfile, apfile, babyfile & ".RSA")
+                        assembled = AssembleFiles(babyfile, apfile, babyfile & ".RSA")
 
-                        If bool1 Then
+                        If assembled Then
                             ScreenMousePointer(frm, MousePointer.hourglass)
                             If FileEx(babyfile) Then
                                 Kill_(babyfile)
