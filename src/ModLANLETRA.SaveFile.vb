@@ -118,9 +118,9 @@ Partial Module ModLANLETRA
                 ' is 51200 + 48 + 800 = 52048 bytes. A shorter buffer throws inside the loops.
                 FileLen = ((AnzFelder * AnzFelder * 4 * 2) * 4 * 2) + 16 + 16 + ((AnzFelder * AnzFelder * 4 * 2) * 4 * 2) + 16 + (20 * (scotomaMax - 0) * 2) + (20 * (scotomaMax - 0) * 2)
                 If FiNaNoDialog.Length = 0 Then
-                    ' 6 equals MsgBoxResult.Yes, so when no path is passed the name always comes
-                    ' from GetProfSaveFileName and an existing file is overwritten.
-                    Dim tmpAsk As Integer = 6
+                    ' tmpAsk is always MsgBoxResult.Yes, so when no path is passed the name always
+                    ' comes from GetProfSaveFileName and an existing file is overwritten.
+                    Dim tmpAsk As Integer = MsgBoxResult.Yes
                     If tmpAsk = MsgBoxResult.Cancel Then
                         saveActive = False
                         Return True
