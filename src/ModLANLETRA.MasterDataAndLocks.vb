@@ -378,7 +378,7 @@ L0:
                     ' to take the lock loads these changes.
                     TreeviewSave(tv, TreeViewBackupFile, aesKey, il)
                     Pause2(100)
-                    If Kill_(TreeViewLockFile, VERTRES) Then
+                    If Kill_(TreeViewLockFile, 10) Then
                         unlockNetTreeview = True
                     Else
                         unlockNetTreeview = False

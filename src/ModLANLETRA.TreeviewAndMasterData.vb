@@ -48,9 +48,9 @@ Partial Module ModLANLETRA
                     TimeDT = Span(TimeDT, " ", vbBinaryCompare, 0, False, True, 1)
                 End If
 
-                ' VERTRES characters of the last-write time's string form are compared with the
-                ' date taken from the file name.
-                If CDate(Left_(TimeLW, VERTRES)) <> CDate(TimeDT) Then
+                ' The first 10 characters of the last-write time's string form are compared with
+                ' the date taken from the file name.
+                If CDate(Left_(TimeLW, 10)) <> CDate(TimeDT) Then
                     If IsDate(TimeDT) Then
                     End If
                 End If
