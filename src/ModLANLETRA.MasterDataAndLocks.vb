@@ -78,7 +78,7 @@ L0:
     Public Function GetAllMasterdata(ByVal maxNumber As Integer, Optional ByVal background As Boolean = False) As StammPatDataStrk()
         ' The array always ends with one spare slot past the last record, which callers must skip.
         ' An exception returns Nothing, and a missing file returns one blank record.
-        Dim Sss(0) As StammPatDataStrk
+        Dim records(0) As StammPatDataStrk
         Dim line As String
         Try
 
@@ -86,8 +86,8 @@ L0:
             Dim x As StammPatDataStrk = initStammPatData()
             line = GetTextFile(StammDatenFile, 8, True, vbCrLf)
             If IsNothing(line) Then
-                Sss(0) = x
-                Return Sss
+                records(0) = x
+                Return records
             End If
 
             Dim cnt As Integer = 0
@@ -112,9 +112,9 @@ L0:
                         ' Re-reads the record by its own number, so a customer whose names are
                         ' shared or not in the key list is listed as itself.
                         x = GetMasterData(ss, "", "")
-                        Sss(idx) = x
+                        records(idx) = x
                         idx += 1
-                        ReDim Preserve Sss(idx)
+                        ReDim Preserve records(idx)
                     End If
                     If Not background Then
                         ' The bar shows half the record count, and its maximum grows when that
@@ -133,9 +133,9 @@ L0:
                 line = Replace(line, sr1, "", 1, 1, CompareMethod.Text)
             Loop
         Catch ex As Exception
-            Sss = Nothing
+            records = Nothing
         End Try
-        Return Sss
+        Return records
     End Function
 
     Public Function GetStammDataNames(ByVal pb As ToolStripProgressBar) As String()
