@@ -1,5 +1,4 @@
 Imports System.Math
-Imports WindowsApplication1.BasicFunc
 
 Partial Module ModLANLETRA
 

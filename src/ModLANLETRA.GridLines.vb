@@ -1,11 +1,8 @@
 Option Strict Off
 Option Explicit On
 
-Imports System.ComponentModel
 Imports System.Drawing.Drawing2D
 Imports System.Drawing.Imaging
-Imports System.Reflection.Emit
-Imports System.Runtime.InteropServices
 
 Partial Module ModLANLETRA
 

@@ -1,27 +1,5 @@
-Imports System
-Imports System.Drawing
-Imports System.Drawing.Bitmap
-Imports System.Drawing.Drawing2D
-Imports System.Drawing.Color
-Imports System.Drawing.Imaging
-Imports System.Drawing.Printing
-Imports System.Drawing.Image
-Imports System.Drawing.Graphics
-Imports System.Drawing.Point
-Imports System.Drawing.Drawing2D.CoordinateSpace
-Imports System.Drawing.Drawing2D.GraphicsPath
-Imports System.Drawing.Drawing2D.Matrix
-Imports System.IO
 Imports System.Math
-Imports System.Runtime.InteropServices
-Imports System.Security
 Imports System.Threading
-Imports System.Web.HttpUtility
-Imports System.Windows.Forms
-Imports System.Windows.Forms.CheckBox
-Imports System.Windows.Forms.ControlStyles
-Imports System.Xml
-Imports System.Xml.XmlNode
 
 Partial Module ModLANLETRA
 
