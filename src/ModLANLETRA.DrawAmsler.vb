@@ -10,7 +10,7 @@ Partial Module ModLANLETRA
     Public Sub CtrlMouseWheel(ByRef frm As Form1, ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Dim ichStep As Integer
         Try
-            WriteLog("ModLANLETRA.CtrlMouseWheel, value notChangeable: " & notChangeable, MaxPwdCount, 0, 0, True)
+            WriteLog("ModLANLETRA.CtrlMouseWheel, value notChangeable: " & notChangeable, 1000, 0, 0, True)
 
 
             If notChangeable = True Then Exit Sub

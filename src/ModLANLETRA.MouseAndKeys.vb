@@ -392,7 +392,7 @@ errhand:
             End If
             ' A treeview 10 pixels wide or less is widened to the right edge less winPadding, e.g.
             ' form 1200, left 900, padding 10 gives 290.
-            If frm.TreeView1.Width <= VERTRES Then
+            If frm.TreeView1.Width <= 10 Then
                 frm.TreeView1.Width = frm.Width - frm.TreeView1.Left - winPadding
             End If
             If ShowTreeviewPerm = False Then
