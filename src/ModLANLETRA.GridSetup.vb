@@ -351,7 +351,7 @@ REM Hier muß entschieden werden, was in die Patientendaten geschrieben wird !
 
     Public Sub initAmslerScreen(ByRef frm As Form1)
         ' set ScreenSize
-        On Error GoTo L0
+        On Error GoTo ErrHandler
 
         WriteLog("Do ModLANLETRA.initAmslerScreen", 1100, 0, 0, True)
 
@@ -385,7 +385,7 @@ REM Hier muß entschieden werden, was in die Patientendaten geschrieben wird !
         AFeldBreite = AFeldDim / AnzFelder
 
         Exit Sub
-L0:
+ErrHandler:
         WriteLog("ModLANLETRA.initAmslerScreen: " + Err.Description, logmode, Err.Number, 0, True)
         ' Errors are logged and execution continues at the next statement.
         Resume Next
@@ -394,14 +394,14 @@ L0:
 
     Public Function GetTitleHeight() As Integer
 
-        On Error GoTo L0
+        On Error GoTo ErrHandler
         WriteLog("Do Form1_GetTitleHeight", 1100, 0, 0, True)
 
         ' Always returns 0, so iCaptionHeight is 0.
         GetTitleHeight = 0
 
         Exit Function
-L0:
+ErrHandler:
         WriteLog("Form1.GetTitleHeight: " + Err.Description, logmode, Err.Number, 0, True)
         Resume Next
 
