@@ -491,13 +491,13 @@ ErrHandler:
                                                    onlyCalculation, calcAll, WelchesAuge, ResultString)
                 frm.lblValues.Tag = ResultString
             Case 1
-                Dim mMetaRA As Boolean = False
+                Dim metaMarked As Boolean = False
                 ' Method 2 gets True only when the given eye's meta mark is "+". With eye 0 it
                 ' always gets False.
-                If WelchesAuge = 2 And MetaMarkRA = "+" Then mMetaRA = True
-                If WelchesAuge = 1 And MetaMarkLA = "+" Then mMetaRA = True
+                If WelchesAuge = 2 And MetaMarkRA = "+" Then metaMarked = True
+                If WelchesAuge = 1 And MetaMarkLA = "+" Then metaMarked = True
                 frm.lblValues.Text = CalculateAmsler_2(AmslerBezierFeldH, AmslerBezierFeldV, scotoma, scotomaMeta, VA_Result_Scotoma,
-                                                            frm.cbHori.Checked, frm.cbVert.Checked, mMetaRA,
+                                                            frm.cbHori.Checked, frm.cbVert.Checked, metaMarked,
                                                             onlyCalculation, calcAll, WelchesAuge, ResultString)
                 frm.lblValues.Tag = ResultString
 

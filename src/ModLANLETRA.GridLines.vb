@@ -405,8 +405,8 @@ ErrHandler:
                 If clsUpdate.GetUpdate(setupExe, Comment) Then
                     Dim txtComment As String = TempDir & "version.txt"
                     txtComment = clsNetwork.DownloadFile(Comment, txtComment)
-                    Dim response2 As MsgBoxResult = MsgBox_(mellanoFont, St(214) & vbLf & vbLf & GetTextFile(txtComment, 8, True, vbCrLf), MsgBoxO, MessageBoxButtons.YesNo, " ", MessageBoxIcon.Information)
-                    If response2 = MsgBoxResult.Yes Then
+                    Dim response As MsgBoxResult = MsgBox_(mellanoFont, St(214) & vbLf & vbLf & GetTextFile(txtComment, 8, True, vbCrLf), MsgBoxO, MessageBoxButtons.YesNo, " ", MessageBoxIcon.Information)
+                    If response = MsgBoxResult.Yes Then
                         frmDownloadFile.DownloadFileURL = setupExe
                         frmDownloadFile.Show()
                     End If

@@ -338,12 +338,12 @@ errhand:
                 Else
                     scotomaCur_Meta = GetScotoma1stFree(scotoma_Meta)
                 End If
-                Dim gelb As New Pen(Color.Red, 1)
+                Dim redPen As New Pen(Color.Red, 1)
                 For iScot = 1 To iDrawScotomCount
-                    mygraphics.DrawLine(gelb, scotmanuell(iScot - 1), scotmanuell(iScot))
+                    mygraphics.DrawLine(redPen, scotmanuell(iScot - 1), scotmanuell(iScot))
                 Next
                 ' und eine Verbindung von letztem zum 1.Punkt
-                mygraphics.DrawLine(gelb, scotmanuell(iDrawScotomCount), scotmanuell(0))
+                mygraphics.DrawLine(redPen, scotmanuell(iDrawScotomCount), scotmanuell(0))
                 ' manuelles Zeichnen beenden
                 bDrawScotom = False
                 ' Ellipse berechnen und darstellen
