@@ -15,7 +15,7 @@ Partial Module ModLANLETRA
         Dim st1 As String = ""
         Dim ngemputst As String
         Dim ngemstr As String
-        Calcdistance(False) '(abstand) > der maximal mögliche Abstand der Messpunkte
+        calcDistance(False) '(abstand) > der maximal mögliche Abstand der Messpunkte
         If CalcMethod < 2 Then
             st1 = St(26) & ": " & St(120) & " " & Strings.Format(gDeviation, "0.000") & dDelim & St(210) & ": " &
                   Strings.Format(Ind1, "0.00") & dDelim & St(211) &

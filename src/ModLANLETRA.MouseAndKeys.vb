@@ -12,7 +12,7 @@ Partial Module ModLANLETRA
 
         On Error GoTo errhand
         If Not bRedrawActiv Then
-            Dim p1 As Point, FeldRange As Boolean
+            Dim P1 As Point, FeldRange As Boolean
             Dim sKey As String = ""
             Dim mausx As Integer = 0
             Dim mausy As Integer = 0
