@@ -1,27 +1,5 @@
-Imports System
-Imports System.Drawing
-Imports System.Drawing.Bitmap
-Imports System.Drawing.Drawing2D
-Imports System.Drawing.Color
-Imports System.Drawing.Imaging
-Imports System.Drawing.Printing
-Imports System.Drawing.Image
-Imports System.Drawing.Graphics
-Imports System.Drawing.Point
-Imports System.Drawing.Drawing2D.CoordinateSpace
-Imports System.Drawing.Drawing2D.GraphicsPath
-Imports System.Drawing.Drawing2D.Matrix
-Imports System.IO
 Imports System.Math
-Imports System.Runtime.InteropServices
-Imports System.Security
 Imports System.Threading
-Imports System.Web.HttpUtility
-Imports System.Windows.Forms
-Imports System.Windows.Forms.CheckBox
-Imports System.Windows.Forms.ControlStyles
-Imports System.Xml
-Imports System.Xml.XmlNode
 
 Partial Module ModLANLETRA
 
@@ -37,7 +15,7 @@ Partial Module ModLANLETRA
         Dim st1 As String = ""
         Dim ngemputst As String
         Dim ngemstr As String
-        Calcdistance(False) '(abstand) > der maximal mögliche Abstand der Messpunkte
+        calcDistance(False) '(abstand) > der maximal mögliche Abstand der Messpunkte
         If CalcMethod < 2 Then
             st1 = St(26) & ": " & St(120) & " " & Strings.Format(gDeviation, "0.000") & dDelim & St(210) & ": " &
                   Strings.Format(Ind1, "0.00") & dDelim & St(211) &

@@ -1,5 +1,3 @@
-Imports System.Drawing.Drawing2D
-
 Partial Module ModLANLETRA
     'Viewer
 
@@ -14,7 +12,7 @@ Partial Module ModLANLETRA
 
         On Error GoTo errhand
         If Not bRedrawActiv Then
-            Dim p1 As Point, FeldRange As Boolean
+            Dim P1 As Point, FeldRange As Boolean
             Dim sKey As String = ""
             Dim mausx As Integer = 0
             Dim mausy As Integer = 0
@@ -340,12 +338,12 @@ errhand:
                 Else
                     scotomaCur_Meta = GetScotoma1stFree(scotoma_Meta)
                 End If
-                Dim gelb As New Pen(Color.Red, 1)
+                Dim redPen As New Pen(Color.Red, 1)
                 For iScot = 1 To iDrawScotomCount
-                    mygraphics.DrawLine(gelb, scotmanuell(iScot - 1), scotmanuell(iScot))
+                    mygraphics.DrawLine(redPen, scotmanuell(iScot - 1), scotmanuell(iScot))
                 Next
                 ' und eine Verbindung von letztem zum 1.Punkt
-                mygraphics.DrawLine(gelb, scotmanuell(iDrawScotomCount), scotmanuell(0))
+                mygraphics.DrawLine(redPen, scotmanuell(iDrawScotomCount), scotmanuell(0))
                 ' manuelles Zeichnen beenden
                 bDrawScotom = False
                 ' Ellipse berechnen und darstellen
@@ -394,7 +392,7 @@ errhand:
             End If
             ' A treeview 10 pixels wide or less is widened to the right edge less winPadding, e.g.
             ' form 1200, left 900, padding 10 gives 290.
-            If frm.TreeView1.Width <= VERTRES Then
+            If frm.TreeView1.Width <= 10 Then
                 frm.TreeView1.Width = frm.Width - frm.TreeView1.Left - winPadding
             End If
             If ShowTreeviewPerm = False Then
