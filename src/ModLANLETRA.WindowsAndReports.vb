@@ -309,7 +309,7 @@ Partial Module ModLANLETRA
         End If
     End Sub
 
-    Public Function writeReportRecord(ByVal FiNa As String, ByVal Record As String, Optional ByVal EncryptKeyBlowfish As String = "", Optional ByVal encNo As Integer = 0) As Boolean
+    Public Function writeReportRecord(ByVal FiNa As String, ByVal Record As String, Optional ByVal EncryptKey As String = "", Optional ByVal encNo As Integer = 0) As Boolean
         Dim rs As String
         Dim record_no As Integer
         Dim rsSplit() As String
@@ -329,10 +329,10 @@ Partial Module ModLANLETRA
                 ' record. Any other value leaves enc_content empty. The key string is always
                 ' UTF-8.
                 If encNo = 0 Then
-                    enc_txt = clsCrypto.EncryptAES(TextString2ByteArray(Record, CodePages._Default), TextString2ByteArray(EncryptKeyBlowfish, CodePages.UTF8), 256)
+                    enc_txt = clsCrypto.EncryptAES(TextString2ByteArray(Record, CodePages._Default), TextString2ByteArray(EncryptKey, CodePages.UTF8), 256)
                     enc_content = clsCrypto.txt2hex(ByteArray2TextString(enc_txt, 1, CodePages._Default))
                 ElseIf encNo = 8 Then
-                    enc_txt = clsCrypto.EncryptAES(TextString2ByteArray(Record, CodePages.UTF8), TextString2ByteArray(EncryptKeyBlowfish, CodePages.UTF8), 256)
+                    enc_txt = clsCrypto.EncryptAES(TextString2ByteArray(Record, CodePages.UTF8), TextString2ByteArray(EncryptKey, CodePages.UTF8), 256)
                     enc_content = clsCrypto.txt2hex(ByteArray2TextString(enc_txt, 1, CodePages.UTF8))
                 End If
                 If FileEx(FiNa) Then
