@@ -186,7 +186,7 @@ Public Class clsCrypto
         Dim CspContainername As String
         Dim Decrypt As String = ""
 
-        CspProvider = 1
+        CspProvider = PROV_RSA_FULL
         CspContainername = "{myCryptoAPIkeycontainername}"
         Dim res As Integer = 1
         ccsp = New CspParameters(CspProvider)
@@ -395,7 +395,7 @@ Public Class clsCrypto
         Dim erg As Boolean = False
         Dim subF() As String
         Dim sf As Integer
-        subF = GetSubFiles(AddSlash(FolNa, False, "\", True), "*.*", 0, True)
+        subF = GetSubFiles(AddSlash(FolNa, False, "\", True), "*.*", FilesOrDirs.Files, True)
 
         For sf = 0 To UBound(subF)
             If EncryptAESFile(subF(sf), subF(sf) & ".aes", aesKey) Then
