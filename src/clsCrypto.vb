@@ -812,10 +812,10 @@ Public Class clsCrypto
     Public Shared Function CreateSHA512Hash(Key() As Byte) As Byte()
         ' nachgebaut aus website: https://stackoverflow.com/questions/17888037/creating-sha-1-hash-in-vb-net
         WriteLog("do clsCrypto.CreateSHA512Hash: " & Key.ToString, 999, 0, 0, True)
-        Dim hmac As New System.Security.Cryptography.SHA512CryptoServiceProvider
-        hmac.Initialize()
-        hmac.ComputeHash(Key)
-        Return hmac.Hash
+        Dim hash As New System.Security.Cryptography.SHA512CryptoServiceProvider
+        hash.Initialize()
+        hash.ComputeHash(Key)
+        Return hash.Hash
     End Function
     Public Shared Function CreateSHA384Hash(Key() As Byte) As Byte()
         ' nachgebaut aus website: https://stackoverflow.com/questions/17888037/creating-sha-1-hash-in-vb-net
