@@ -186,7 +186,7 @@ Public Class clsCrypto
         Dim CspContainername As String
         Dim Decrypt As String = ""
 
-        CspProvider = 1
+        CspProvider = PROV_RSA_FULL
         CspContainername = "{myCryptoAPIkeycontainername}"
         Dim res As Integer = 1
         ccsp = New CspParameters(CspProvider)
@@ -395,7 +395,7 @@ Public Class clsCrypto
         Dim erg As Boolean = False
         Dim subF() As String
         Dim sf As Integer
-        subF = GetSubFiles(AddSlash(FolNa, False, "\", True), "*.*", 0, True)
+        subF = GetSubFiles(AddSlash(FolNa, False, "\", True), "*.*", FilesOrDirs.Files, True)
 
         For sf = 0 To UBound(subF)
             If EncryptAESFile(subF(sf), subF(sf) & ".aes", aesKey) Then
@@ -812,10 +812,10 @@ Public Class clsCrypto
     Public Shared Function CreateSHA512Hash(Key() As Byte) As Byte()
         ' nachgebaut aus website: https://stackoverflow.com/questions/17888037/creating-sha-1-hash-in-vb-net
         WriteLog("do clsCrypto.CreateSHA512Hash: " & Key.ToString, 999, 0, 0, True)
-        Dim hmac As New System.Security.Cryptography.SHA512CryptoServiceProvider
-        hmac.Initialize()
-        hmac.ComputeHash(Key)
-        Return hmac.Hash
+        Dim hash As New System.Security.Cryptography.SHA512CryptoServiceProvider
+        hash.Initialize()
+        hash.ComputeHash(Key)
+        Return hash.Hash
     End Function
     Public Shared Function CreateSHA384Hash(Key() As Byte) As Byte()
         ' nachgebaut aus website: https://stackoverflow.com/questions/17888037/creating-sha-1-hash-in-vb-net
