@@ -351,7 +351,7 @@ REM Hier muß entschieden werden, was in die Patientendaten geschrieben wird !
 
     Public Sub initAmslerScreen(ByRef frm As Form1)
         ' set ScreenSize
-        On Error GoTo ErrHandler
+        On Error GoTo L0
 
         WriteLog("Do ModLANLETRA.initAmslerScreen", 1100, 0, 0, True)
 
@@ -385,7 +385,7 @@ REM Hier muß entschieden werden, was in die Patientendaten geschrieben wird !
         AFeldBreite = AFeldDim / AnzFelder
 
         Exit Sub
-ErrHandler:
+L0:
         WriteLog("ModLANLETRA.initAmslerScreen: " + Err.Description, logmode, Err.Number, 0, True)
         ' Errors are logged and execution continues at the next statement.
         Resume Next
@@ -394,14 +394,14 @@ ErrHandler:
 
     Public Function GetTitleHeight() As Integer
 
-        On Error GoTo ErrHandler
+        On Error GoTo L0
         WriteLog("Do Form1_GetTitleHeight", 1100, 0, 0, True)
 
         ' Always returns 0, so iCaptionHeight is 0.
         GetTitleHeight = 0
 
         Exit Function
-ErrHandler:
+L0:
         WriteLog("Form1.GetTitleHeight: " + Err.Description, logmode, Err.Number, 0, True)
         Resume Next
 
