@@ -1,4 +1,3 @@
-Imports Mellano
 Imports System.Math
 Imports System.Security
 Imports System.IO.Compression

@@ -4,7 +4,6 @@ Imports System.Management
 Imports System.IO.Compression
 Imports WindowsApplication1.clsNetwork
 Imports WindowsApplication1.BasicFunc
-Imports WindowsApplication1.XmlData
 
 Partial Module ModLANLETRA
 
