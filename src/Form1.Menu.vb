@@ -249,7 +249,6 @@ Err:
         Dim errText As String = ""
         Dim MailAttach() As String
         Dim ret As String = ""
-        Dim submit As String
         Dim objfrmNotepad As frmNotepad
 
         errText = "Version: " & System.Environment.Version.ToString & " / " & lWinOs & vbNewLine

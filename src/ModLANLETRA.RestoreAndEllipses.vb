@@ -9,7 +9,6 @@ Partial Module ModLANLETRA
         Dim myret As Integer = 0
         Dim FiA() As String
         Dim DDatum, AktDateiZeit, Jetzt As Date
-        Dim dateiName As String
         Dim i As Integer
         Dim FlA(1) As String
         Dim iniFile As String

@@ -30,15 +30,11 @@ Partial Module ModLANLETRA
         Dim res_Str As String
         Dim rstr As String
         Dim tmpCodePage As CodePages
-        Dim pos3, pos As Integer
-        Dim exitCode As Integer
         Dim mycmbPat As String
         Dim tmpStammRecord As StammPatDataStrk
-        Dim n1 As Integer
         Dim cNow As DateTime
         Dim AccMsg As String
         Dim n0 As Integer
-        Dim scotomatmp As Integer
         Dim SaveFileOK As Boolean = False
         ReDim n(2)
         count = 0

@@ -65,7 +65,7 @@ Public Class clsCrypto
         aesSalt(15) = 0
     End Sub
     Public Shared Function hex2txt(shex As String) As String
-        Dim swas, s1 As String
+        Dim swas As String
         Dim i As Integer = 0
 
         swas = Space(Len(shex) / 2)
@@ -76,7 +76,7 @@ Public Class clsCrypto
     End Function
 
     Public Shared Function txt2hex(txt As String) As String
-        Dim swas, s1, s As String
+        Dim swas, s As String
         Dim i As Integer = 0
         swas = ""
         s = Space(Len(txt) * 2)
@@ -374,7 +374,7 @@ Public Class clsCrypto
     End Function
 
     Public Shared Function EncryptAES(Original() As Byte, aesKey() As Byte, Optional AESKeySize As Integer = 256) As Byte()
-        Dim A, B, t, s As String
+        Dim A, B, t As String
         Dim fr As Integer = 0
 
         B = ""
@@ -452,12 +452,11 @@ Public Class clsCrypto
     Public Shared Function EncryptAESFile_(FiNa As String, toFileName As String, aesKey() As Byte, Optional HexOut As Boolean = False) As Boolean
         Dim retval As Integer
         Dim i As Integer = 0
-        Dim BSize As Integer
         Dim temp As String
         temp = ""
         Dim PufferLen As Integer = 0
         Dim zeile As Integer = 0
-        Dim ende, Original() As Byte
+        Dim Original() As Byte
         Dim B2BNew() As Byte
 
         Try
@@ -535,7 +534,6 @@ Public Class clsCrypto
         ' wenn OverwriteIfExist = True, dann vorhandene Dateien überschreiben.
         Dim i, st, fileLen, pos As Integer
         Dim chunk() As Byte ' ein Byte-Array, dass jeweils nur einen Chunk enthält, der entschlüsselt wird.
-        Dim result As String
         Dim B2BNew() As Byte
         Dim B2BOld() As Byte
 
@@ -673,7 +671,6 @@ Public Class clsCrypto
         Dim enc As Encoding = Encoding.UTF8
         Dim ret As String
         Dim temp() As Char = Nothing
-        Dim o As String
 
         If AESKeySize <> 256 Then
             Blen = 16
@@ -852,9 +849,7 @@ Public Class clsCrypto
         Dim RC2Alg As RC2CryptoServiceProvider = New RC2CryptoServiceProvider()
         Dim trans1 As ICryptoTransform
         Dim trans2 As ICryptoTransform          ' ICryptoTransform objects
-        Dim toEncrypt As Byte()
         Dim orgbytes As Byte()
-        Dim iv As Byte()
         Dim sencrypt As CryptoStream
         Dim msencrypt As MemoryStream
         Dim msdecrypt As MemoryStream           'MemoryStream Objects
@@ -1091,7 +1086,6 @@ Public Class clsCrypto
         Dim upo As Integer
         Dim Uppercase As Boolean
         Dim Lowercase As Boolean
-        Dim Symbols As Boolean
         Dim strass As Integer
 
         Dim maxschritt As Integer = Len(Pwd)
@@ -1183,7 +1177,6 @@ Public Class clsCrypto
         Dim n As Integer = 0
         Dim retval As String = ""
         Dim zahl As String = ""
-        Dim ran As Long
         Dim so As Integer
         System.Security.Cryptography.RandomNumberGenerator.Create.GetNonZeroBytes(randombytes)
         ' hier entsteht ein random-Byte-Array, jedes Byte als Zahl =>0
