@@ -39,7 +39,7 @@ Partial Module ModLANLETRA
         Dim diameterA As Double = 0
         Dim diameterB As Double = 0
         Dim sizeX As Double = 0
-        Dim ofsek As Integer = 0, ofY As Integer = 0
+        Dim ofX As Integer = 0, ofY As Integer = 0
         Dim posX As Integer = 0, posY As Integer = 0
         Dim toleranz As Integer = 1
         Dim ScotomArea As String = ""
@@ -77,11 +77,11 @@ Partial Module ModLANLETRA
                 ' and j = 3 and j = 4 both give 0.
                 ofY = CInt(j - AnzFelder / 2 + 1)
                 For i = 0 To AnzFelder - 1
-                    ofsek = CInt(i - AnzFelder / 2 + 1)
+                    ofX = CInt(i - AnzFelder / 2 + 1)
                     ' D is 1 at the centre cell and grows with the offset. The weight 10 /
                     ' (D^2 + 50) * 5 is ≈ 0.98 at D = 1 and ≈ 0.67 at D = 5 (offsets 3 and 4),
                     ' so central deviations count more.
-                    D = Sqrt(ofsek ^ 2 + ofY ^ 2) + 1 'Abstand Amslerpunkt von zentralem Punkt
+                    D = Sqrt(ofX ^ 2 + ofY ^ 2) + 1 'Abstand Amslerpunkt von zentralem Punkt
 
                     ' Only P(1) is used, so P needs an upper bound of at least 1. Only control
                     ' point 1 of each cell is compared.
@@ -265,7 +265,7 @@ fehler:
         Dim diameterA As Double = 0
         Dim diameterB As Double = 0
         Dim sizeX As Double = 0
-        Dim ofY As Integer = 0, ofsek As Integer = 0
+        Dim ofY As Integer = 0, ofX As Integer = 0
         Dim posX As Integer = 0, posY As Integer = 0
         Dim toleranz As Integer = 1
         Dim notEmpty As Boolean = False
@@ -296,8 +296,8 @@ fehler:
             For j = 0 To AnzFelder - 1
                 ofY = CInt(j - AnzFelder / 2 + 1)
                 For i = 0 To AnzFelder - 1
-                    ofsek = CInt(i - AnzFelder / 2 + 1)
-                    D = Sqrt(ofsek ^ 2 + ofY ^ 2) + 1 'Abstand Amslerpunkt von zentralem Punkt
+                    ofX = CInt(i - AnzFelder / 2 + 1)
+                    D = Sqrt(ofX ^ 2 + ofY ^ 2) + 1 'Abstand Amslerpunkt von zentralem Punkt
 
                     P(1).X = AmslerBezierFeldV(i, j, 1).X
                     posX = CInt(Round((j + 1) * AFeldBreite + 0))
@@ -461,7 +461,7 @@ fehler:
         Dim diameterA As Double = 0
         Dim diameterB As Double = 0
         Dim sizeX As Double = 0
-        Dim ofY As Integer = 0, ofsek As Integer = 0
+        Dim ofY As Integer = 0, ofX As Integer = 0
         Dim posX As Integer = 0, posY As Integer = 0
         Dim toleranz As Integer = 1
         Dim ScotomArea As String = ""
@@ -501,8 +501,8 @@ fehler:
             For j = 0 To AnzFelder - 1
                 ofY = CInt(j - AnzFelder / 2 + 1)
                 For i = 0 To AnzFelder - 1
-                    ofsek = CInt(i - AnzFelder / 2 + 1)
-                    D = Sqrt(ofsek ^ 2 + ofY ^ 2) + 1 'Abstand Amslerpunkt von zentralem Punkt
+                    ofX = CInt(i - AnzFelder / 2 + 1)
+                    D = Sqrt(ofX ^ 2 + ofY ^ 2) + 1 'Abstand Amslerpunkt von zentralem Punkt
 
                     P(1).X = AmslerBezierFeldV(i, j, 1).X
                     posX = CInt(Round((j + 1) * AFeldBreite + 0))

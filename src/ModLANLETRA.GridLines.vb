@@ -476,12 +476,12 @@ ErrHandler:
         monRect.Width = System.Windows.Forms.Screen.AllScreens(BiggestScreen).Bounds.Width
         monRect.Height = System.Windows.Forms.Screen.AllScreens(BiggestScreen).Bounds.Height
         Dim pf As Boolean = False
-        Dim uighe As Integer = frm.StatusStrip1.Height + frm.MenuStrip1.Height + frm.lblValues.Height
+        Dim barsHeight As Integer = frm.StatusStrip1.Height + frm.MenuStrip1.Height + frm.lblValues.Height
         Dim f As Double = System.Windows.Forms.Screen.AllScreens(BiggestScreen).Bounds.Height / System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height
         ' This is the primary screen height scaled to the biggest screen's height, minus the
-        ' bars. A 1920x1080 biggest screen with a 1080 px primary screen gives 1080 - uighe.
-        WorkScreenHeight = CInt(System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height * f) - uighe
-        AFeldDim = WorkScreenHeight - uighe
+        ' bars. A 1920x1080 biggest screen with a 1080 px primary screen gives 1080 - barsHeight.
+        WorkScreenHeight = CInt(System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height * f) - barsHeight
+        AFeldDim = WorkScreenHeight - barsHeight
         WriteLog("ModLANLETRA.calcMainFormSize.New AFeldDim: " & AFeldDim, 900, 0, 0, True)
         If resize Then
             WriteLog("ModLANLETRA.calcMainFormSize.New Me.Height: " & frm.Height, 900, 0, 0, True)
@@ -495,7 +495,7 @@ ErrHandler:
             End If
             WriteLog("ModLANLETRA.calcMainFormSize.New Me.Width: " & frm.Width, 900, 0, 0, True)
             If r.Height < 200 Then
-                frm.Height = WorkScreenHeight + uighe
+                frm.Height = WorkScreenHeight + barsHeight
                 pf = True
             Else
                 frm.Height = r.Height
@@ -531,8 +531,8 @@ ErrHandler:
         Resume Next
     End Sub
     Public Function GetAFeldDim(frm As Form1) As Integer
-        Dim uighe As Integer = frm.StatusStrip1.Height + frm.MenuStrip1.Height + frm.lblValues.Height
-        Return WorkScreenHeight - uighe
+        Dim barsHeight As Integer = frm.StatusStrip1.Height + frm.MenuStrip1.Height + frm.lblValues.Height
+        Return WorkScreenHeight - barsHeight
     End Function
 
 End Module

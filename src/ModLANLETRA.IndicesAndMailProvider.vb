@@ -222,13 +222,13 @@ err_:
     End Sub
 
     Public Sub getMozillaMailProvider(ByVal FiNa As String)
-        Dim husi As New ModLANLETRA1
-        husi.fil = FiNa
+        Dim worker As New ModLANLETRA1
+        worker.fil = FiNa
         Try
             ' The call returns at once without waiting for h2_main, and exceptions raised inside
             ' the thread are not caught here. A new Thread is a foreground thread, so it keeps the
             ' process alive until it ends.
-            Dim trd As New Thread(AddressOf husi.h2_main)
+            Dim trd As New Thread(AddressOf worker.h2_main)
             trd.Start()
         Catch ex As Exception
             WriteLog("ModLANLETRA.getMozillaMailProvider: " & ex.Message, logmode, 0, 0, True)
