@@ -101,7 +101,7 @@ Partial Module ModLANLETRA
                         ' value has already gone into the worst, sum and area totals above.
                         sizeX = sizeX * 10.0 / (D ^ 2 + 50.0) * 5.0
                         'mit Abstand zum Zentrum
-                        AmslerAreasVert = AmslerAreasVert + CDbl(10) / (D ^ 2 + 50) * 5.0
+                        AmslerAreasVert = AmslerAreasVert + 10 / (D ^ 2 + 50) * 5.0
                         ScotomeAmslerVert = ScotomeAmslerVert + D
                         diameterA = diameterA + sizeX
                         AmslerScotomkount = AmslerScotomkount + 1.0
@@ -118,7 +118,7 @@ Partial Module ModLANLETRA
                         ScotomSantaFactorHori = ScotomSantaFactorHori + sizeX
                         sizeX = sizeX * 10.0 / (D ^ 2 + 50.0) * 5.0
                         'mit Abstand zum Zentrum
-                        AmslerAreasVert = AmslerAreasVert + CDbl(10) / (D ^ 2 + 50) * 5.0
+                        AmslerAreasVert = AmslerAreasVert + 10 / (D ^ 2 + 50) * 5.0
                         ScotomeAmslerHori = ScotomeAmslerHori + D
                         diameterB = diameterB + sizeX
                         AmslerScotomkount = AmslerScotomkount + 1.0
@@ -155,7 +155,7 @@ Partial Module ModLANLETRA
                     ScorValueAreas = ScotY * ScotX * PI - scoareaX / CDbl(scotomOverLapCount + 1) 'Ellipsenfläche
 
                     'skaliert auf 1 Feld
-                    ScorValueAreas = ScorValueAreas / CDbl(AFeldDim * AFeldDim) * CDbl(30)
+                    ScorValueAreas = ScorValueAreas / (AFeldDim * AFeldDim) * 30
 
                     'mit Abstand zur Mitte
                     radius = AFeldDim / 2.0
@@ -168,12 +168,12 @@ Partial Module ModLANLETRA
                     ' A centre exactly in the middle takes 50, a weight of 2, instead of
                     ' dividing by zero.
                     If Scorinkoeff > 0 Then
-                        Scorinkoeff = CDbl(100) / Scorinkoeff
+                        Scorinkoeff = 100 / Scorinkoeff
                     Else
                         Scorinkoeff = 50
                     End If
                     'damit näher am Fixpunkt großer Wert gibt
-                    Scorinkoeff = Scorinkoeff / CDbl(25)
+                    Scorinkoeff = Scorinkoeff / 25
 
                     ScorValueAreas = ScorValueAreas * Scorinkoeff
 
@@ -309,7 +309,7 @@ fehler:
                         AmslerAreasHori = AmslerAreasHori + sizeX
                         sizeX = sizeX * 10.0 / (D ^ 2 + 50.0) * 5.0
                         'mit Abstand zum Zentrum
-                        AmslerAreasVert = AmslerAreasVert + CDbl(10) / (D ^ 2 + 50) * 5.0
+                        AmslerAreasVert = AmslerAreasVert + 10 / (D ^ 2 + 50) * 5.0
                         ScotomeAmslerVert = ScotomeAmslerVert + D
                         diameterA = diameterA + sizeX
                         AmslerScotomkount = AmslerScotomkount + 1.0
@@ -326,7 +326,7 @@ fehler:
                         AmslerAreasHori = AmslerAreasHori + sizeX
                         sizeX = sizeX * 10.0 / (D ^ 2 + 50.0) * 5.0
                         'mit Abstand zum Zentrum
-                        AmslerAreasVert = AmslerAreasVert + CDbl(10) / (D ^ 2 + 50) * 5.0
+                        AmslerAreasVert = AmslerAreasVert + 10 / (D ^ 2 + 50) * 5.0
                         ScotomeAmslerHori = ScotomeAmslerHori + D
                         diameterB = diameterB + sizeX
                         AmslerScotomkount = AmslerScotomkount + 1.0
@@ -364,7 +364,7 @@ fehler:
                     ScorValueAreas = ScotY * ScotX * PI * 5.0 - scoareaX / CDbl(scotomOverLapCount + 1) * 500.0 'Ellipsenfläche
 
                     'skaliert auf 1 Feld
-                    ScorValueAreas = ScorValueAreas / CDbl(AFeldDim * AFeldDim) * CDbl(30)
+                    ScorValueAreas = ScorValueAreas / (AFeldDim * AFeldDim) * 30
 
                     'mit Abstand zur Mitte
                     radius = AFeldDim / 2.0
@@ -383,7 +383,7 @@ fehler:
                     ' With the 0.15 floor and a positive AFeldDim this value is always
                     ' positive, so the 50 branch is not reached.
                     If Scorinkoeff > 0 Then
-                        Scorinkoeff = CDbl(100) / Scorinkoeff
+                        Scorinkoeff = 100 / Scorinkoeff
                     Else
                         Scorinkoeff = 50
                     End If
@@ -514,7 +514,7 @@ fehler:
                         AmslerAreasHori = AmslerAreasHori + sizeX
                         sizeX = sizeX * 10.0 / (D ^ 2 + 50.0) * 5.0
                         'mit Abstand zum Zentrum
-                        AmslerAreasVert = AmslerAreasVert + CDbl(10) / (D ^ 2 + 50) * 5.0
+                        AmslerAreasVert = AmslerAreasVert + 10 / (D ^ 2 + 50) * 5.0
                         ScotomeAmslerVert = ScotomeAmslerVert + D
                         diameterA = diameterA + sizeX
                         AmslerScotomkount = AmslerScotomkount + 1.0
@@ -531,7 +531,7 @@ fehler:
                         AmslerAreasHori = AmslerAreasHori + sizeX
                         sizeX = sizeX * 10.0 / (D ^ 2 + 50.0) * 5.0
                         'mit Abstand zum Zentrum
-                        AmslerAreasVert = AmslerAreasVert + CDbl(10) / (D ^ 2 + 50) * 5.0
+                        AmslerAreasVert = AmslerAreasVert + 10 / (D ^ 2 + 50) * 5.0
                         ScotomeAmslerHori = ScotomeAmslerHori + D
                         diameterB = diameterB + sizeX
                         AmslerScotomkount = AmslerScotomkount + 1.0
@@ -549,7 +549,7 @@ fehler:
                     ScotX = 0 : ScotY = 0
                 Else
                     MarkArea = ScotX * ScotY * PI * 5.0 'Ellipsenfläche
-                    MarkArea = MarkArea / CDbl(AFeldDim * AFeldDim) * CDbl(30)
+                    MarkArea = MarkArea / (AFeldDim * AFeldDim) * 30
                     ScorValueMark = ScorValueMark + MarkArea
                     ' Each marker also adds 100 / Log(1.1001 + d) / (AFeldDim / 2) * 10 to
                     ' AmslerAreasVert before that total is logged. Log(1.1001) ≈ 0.095 keeps
@@ -573,7 +573,7 @@ fehler:
                     ScotomAreas = ScotX * ScotY * PI * 5.0 'Ellipsenfläche
 
                     'skaliert auf 1 Feld
-                    ScotomAreas = ScotomAreas / CDbl(AFeldDim * AFeldDim) * CDbl(30)
+                    ScotomAreas = ScotomAreas / (AFeldDim * AFeldDim) * 30
 
                     'mit Abstand zur Mitte
                     Scorinkoeff = Log(logAdd + Sqrt((scotoma(j, 0) - radius) ^ 2 + (scotoma(j, 1) - radius) ^ 2)) / 10.0
@@ -582,7 +582,7 @@ fehler:
                     Scorinkoeff = Scorinkoeff / (AFeldDim / 2) * 10.0
 
                     If Scorinkoeff > 0 Then
-                        Scorinkoeff = CDbl(100) / Scorinkoeff
+                        Scorinkoeff = 100 / Scorinkoeff
                     Else
                         Scorinkoeff = 50
                     End If
