@@ -169,7 +169,6 @@ Err:
 
     Private Sub AboutusToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AboutusToolStripMenuItem.Click
 
-        Dim useInternet As String = ""
 
         frmWebHelp.Text = "About us"
         frmWebHelp.InitialWebURL = getcorURL(aboutusURL, Me)

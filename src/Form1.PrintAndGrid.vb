@@ -21,13 +21,11 @@ Partial Public Class Form1
         Dim tInsFont As StringFormat
         Dim borderX1 As Integer = 0
         Dim borderY1 As Integer = 0
-        Dim oldBorderY1 As Integer = 0
 
 
         Dim tColorMode As Boolean = CheckBox1.Checked
         Dim oldHori As Boolean = cbHori.Checked, oldVert As Boolean = cbVert.Checked
         Dim _FontFace As String = "Arial"
-        Dim FontFaceBold As String = "Arial Bold"
         Dim StartNameTextX As Integer = 75
         Dim myInfoTxt As String = ""
         Dim fntHeight As Integer
@@ -276,7 +274,6 @@ Err_:       WriteLog("Form1.PrintDocument1_PrintPage: " & Err.Description, logmo
     End Sub
 
     Private Sub printStandard()
-        Dim defPrinter As Boolean = False
         Dim tKey As String
 
         tKey = WinKey(True)

@@ -452,7 +452,6 @@ Err_handler:
     Private Sub cmdOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOpen.Click
         Dim Answer As Long
         Dim aesKeyNew() As Byte
-        Dim i As Integer = 0
         Dim aesStr As String = ""
         Dim aesKeyOld() As Byte
         Dim fd As New OpenFileDialog

@@ -48,7 +48,6 @@ Partial Module ModLANLETRA
             ' = 612, and 0.01 sensitivity gives 1200.
             Dim Delta As Integer = e.Delta * (1.01 - ClickSensitivity) * 10
             Dim keyStr As String = ""
-            Dim chkSize As Integer = AFeldDim / 10
             Dim chkL As Integer = 0
             Dim chkT As Integer = 0
             If ChgIsFree = False Then Exit Sub

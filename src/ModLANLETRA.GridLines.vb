@@ -10,7 +10,6 @@ Partial Module ModLANLETRA
         On Error GoTo ErrHandler
         WriteLog("Do DrawBezierCurve", 1100, 0, 0, True)
         Dim Points As System.Drawing.Point() = New System.Drawing.Point(3) {}
-        Dim fCoeffs As Single() = New Single(3) {}
         myBezPen = New Pen(focol, thickness)
         myBezPenFat = New Pen(focol, SelLineThick)
         Points(0).X = P(0).X

@@ -495,8 +495,6 @@ L0:
         Dim a As Single
         Dim b As Single
         Dim c As Single
-        Dim hhx As Integer = hx
-        Dim lhy As Integer = hy
         Dim rad As Single
 
         rad = angle * Math.PI / 180

@@ -91,7 +91,6 @@ Partial Module ModLANLETRA
         Dim p As Point = New Point(), center As Point = New Point()
         Dim r As Region = New Region()
         Dim gEllipse(scotomaMax - 1) As Drawing2D.GraphicsPath
-        Dim scale As Single = 1
         Dim s As RectangleF()
         Dim sc As Integer = 0
         Dim z_len As Double
@@ -247,7 +246,6 @@ err_:
             Dim xi As Integer = 99999999
             Dim dif As Integer = 0
             Dim lastAfile As String = ""
-            Dim lastMfile As String = ""
             For i = 0 To UBound(AmslerFilen)
                 st2 = IO.File.GetLastWriteTime(AmslerFilen(i))
                 ' Only calendar dates are compared, and Abs lets future-dated files count too.
@@ -280,7 +278,6 @@ err_:
         Dim dThreshHold As Double = 1.05
         Dim eThreshHold As Double = 1.05
         Dim aThreshHold As Double = 1.05
-        Dim curThreshHold As Double = 1.05
         Dim akInd As LANLETRAIndicies
         ' oldInd must already hold the earlier scores. An old index of 0 makes any positive
         ' current value count as worse.

@@ -33,7 +33,6 @@ Partial Module ModLANLETRA
         End If
         If KdNr.Length > 0 Then
             ' gefunden
-            Dim sr1 As String = ""
             GetMasterData.KdNr = KdNr
             GetMasterData.deleted = CBool(ReadFromIniFile(StammDatenFile, KdNr, "deleted", "", IniRetVal.Logisch, ByteArray2TextString(aesKey, 1, CodePages.UTF8), 0))
             GetMasterData.NachName = CStr(ReadFromIniFile(StammDatenFile, KdNr, "Name", "", IniRetVal.Text, ByteArray2TextString(aesKey, 1, CodePages.UTF8), 0))
@@ -90,7 +89,6 @@ L0:
                 Return records
             End If
 
-            Dim cnt As Integer = 0
             Dim ss As String
             Dim idx As Integer = 0
             ' Drops everything before the first section header at a line start.
@@ -331,7 +329,6 @@ L0:
         Dim n As Integer = 0
         If ignoreNetwork Then Return True
         Try
-            Dim r1 As Boolean = False
 
             ' Set before any check, so it stays True even when the wait times out. Only a failed
             ' unlockNetTreeview clears it.

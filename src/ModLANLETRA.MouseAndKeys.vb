@@ -13,7 +13,6 @@ Partial Module ModLANLETRA
         On Error GoTo errhand
         If Not bRedrawActiv Then
             Dim P1 As Point, FeldRange As Boolean
-            Dim sKey As String = ""
             Dim mausx As Integer = 0
             Dim mausy As Integer = 0
             Dim c As Integer
@@ -477,7 +476,6 @@ errhand:
 
         If e.Modifiers = Keys.ControlKey Or e.Modifiers = Keys.Control Then
             If e.KeyCode = Keys.F Then    'mit CTRL-F Suche aufrufen
-                Dim sKey As String = "", LD1 As Integer = 0
                 searchStr = InputBox("Find: ", "Find", searchStr)
 
                 If bRTB1 Then

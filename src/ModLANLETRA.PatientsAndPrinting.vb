@@ -17,17 +17,13 @@ Partial Module ModLANLETRA
         Dim encStr As String
         Dim PassPhrase As String = ""
         Dim encSessionStr As String = ""
-        Dim adverseContr As String = ""
         Dim encBytesLen As Integer = 0
-        Dim encSource As Integer = 0
         Dim RSAStart As Integer = -1
-        Dim encAESKey() As Byte = ModLANLETRA.aesKey
         Dim decrStr As String
         Dim decBytes() As Byte = Nothing
         Dim dlgOpenFile As New OpenFileDialog
         Dim gridCount As Integer = 0
         Dim FCreatedTime, FAccessTime, FModTime As Date
-        Dim Origin As String = ""
         Dim encDataLen As Integer = 0
 
         GetPatNameFromMeasurement = ""

@@ -94,7 +94,7 @@ Partial Module ModLANLETRA
         Dim RadiusArray() As Integer
         Dim i, allcount, hilf, tpunkt As Integer
         Dim scoRadius, scoMittelWinkel, minY, minX, maxX, maxY, MaxKathAdja, MaxKathOppo, MinKath, hilf2 As Integer
-        Dim ptMinX, ptMinY, ptMaxX, ptMaxY, ptMaxXMinX, ptMaxYMinY As Point
+        Dim ptMinX, ptMinY, ptMaxX, ptMaxY, ptMaxXMinX As Point
         On Error GoTo ErrorHandler
         WriteLog("Do calcEllipse", 1100, 0, 0, True)
         i = 0
@@ -213,7 +213,7 @@ ErrorHandler:
     Public Function calcDistance(Optional temp As Boolean = False) As String
         Dim ret, res As String
         Dim focalLength, focalLengthInch, myDistance As Integer
-        Dim feldSize, DPI, ZR As Double
+        Dim feldSize As Double
         On Error GoTo ErrorHandler
         ret = ""
         WriteLog("Do ModLANLETRA.calcDistance", 1100, 0, 0, True)
@@ -369,15 +369,11 @@ ErrorHandler:
 
     Public Sub AddInfo2Treeview(ByRef frm As Form1, ByRef TV As System.Windows.Forms.TreeView, FiNa As String, NameVorname As String)
         Dim curDate As String
-        Dim datePos, cnt, entryPos As Integer
-        Dim EntryFound, exNode As System.Windows.Forms.TreeNode
+        Dim cnt, entryPos As Integer
+        Dim exNode As System.Windows.Forms.TreeNode
         Dim LADaten As String
-        Dim xname As String
         Dim index As Integer
-        Dim DatePos2 As Integer
         Dim RetPf() As String
-        Dim B() As String
-        Dim myLect As String
 
         'Tag = ID, Name im tooltiptext
         On Error GoTo ErrorHandler

@@ -109,10 +109,8 @@ ErrExit:
     ''' </summary>
     Public Function FindTViewData(Tr As TreeViewRecord) As Integer
         On Error GoTo ErrExit
-        Dim Index As Integer = -1
         Dim i As Integer = 0
         Dim checkDat As Integer = 0
-        Dim checkVal As Integer = 0
         Dim j As Integer = 0
         Dim foundIt As Boolean
 

@@ -226,8 +226,6 @@ L0:
     End Function
     Function AddTreeviewChild(ByVal Parent As TreeNode, ByVal Text As String, ByVal ImageIndex As Integer, Optional ByVal TagText As String = "") As TreeNode
         On Error GoTo L0
-        Dim i As TreeNode = Nothing
-        Dim I2 As TreeNode = Nothing
         Dim childImage As TreeNode
         WriteLog("Do AddTreeViewChild", 1100, 0, 0, True)
         AddTreeviewChild = Nothing
@@ -374,7 +372,6 @@ L0:
 
         Dim retVal As Boolean = False
         Dim noProb As Boolean = True
-        Dim temp As String = ""
         Dim Kd As Long = ReadFromIniFile(StammDatenFile, "Numbers", "KdNo", "1000", IniRetVal.ZahlLong, "", 0)
         Dim c As String  'Client = Name of the Patient from Masterdata
         Dim nHash As String
@@ -552,7 +549,6 @@ L0:
     ' Parameters: Patient names and indicator for new Kd.Nr can be created or not
     ' Return value: Kd.Nr if user sNachname sVorname matches, otherwise empty string
         Dim s As String = ""
-        Dim i As Integer = 0
         Try
             Dim f As String = ""
             ' Trimming here matches SaveMasterData, so lookup and store produce the same hash.

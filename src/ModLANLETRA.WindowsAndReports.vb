@@ -200,7 +200,6 @@ Partial Module ModLANLETRA
         Dim distAuge As Double = 0
         Dim Afeld As Double = (AFeldBreite / ppix) * ZoomFaktorAmsler
         Dim EyeDIstDpt As Double = (Afeld / tanXdeg)
-        Dim d1 As Double = EyeDIstDpt * cm1Zoll
         ' The lens power is added to the eye's power before converting. For example, 58 + 2 = 60
         ' dpt gives 16.67 mm.
         Dim EyeLength As Double = cnvDiop2mm(EyeLengthDpt + dioptrien)

@@ -162,7 +162,6 @@ Public Class clsCrypto
             dataToDecrypt = Convert.FromBase64String(txtMessageToDecrypt + "=")
         End If
 
-        Dim zero As Byte = 0
         RSA.FromXmlString(xmlPrivateKey)
         Dim Decrypt As String = ""
         Try
@@ -188,7 +187,6 @@ Public Class clsCrypto
 
         CspProvider = PROV_RSA_FULL
         CspContainername = "{myCryptoAPIkeycontainername}"
-        Dim res As Integer = 1
         ccsp = New CspParameters(CspProvider)
         ccsp.KeyContainerName = CspContainername
         Dim aLicense As New System.Security.Cryptography.RSACryptoServiceProvider(ccsp)
@@ -375,7 +373,6 @@ Public Class clsCrypto
 
     Public Shared Function EncryptAES(Original() As Byte, aesKey() As Byte, Optional AESKeySize As Integer = 256) As Byte()
         Dim A, B, t As String
-        Dim fr As Integer = 0
 
         B = ""
         A = ""
@@ -406,7 +403,6 @@ Public Class clsCrypto
     End Function
     Public Shared Function EncryptAESFile(FiNa As String, toFileName As String, aesKey() As Byte, Optional HexOut As Boolean = False) As Boolean
         Dim retval As Integer
-        Dim i As Integer = 0
         Dim BSize As Integer = Blocksize
         Dim Puffer(BSize - 1) As Byte
         Dim temp As String
@@ -670,7 +666,6 @@ Public Class clsCrypto
         Dim num_read As Integer = 0
         Dim enc As Encoding = Encoding.UTF8
         Dim ret As String
-        Dim temp() As Char = Nothing
 
         If AESKeySize <> 256 Then
             Blen = 16

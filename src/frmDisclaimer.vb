@@ -4,7 +4,6 @@ Public NotInheritable Class frmDisclaimer
     Private HlpButtonClicked As Boolean = False
 
     Private Sub frmDisclaimer_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        Dim result As Integer = 0
 
         ' btnHelp has DialogResult.Yes, so clicking it also closes the dialog; this flag cancels
         ' that one close and is then cleared so the next close goes through.
