@@ -559,7 +559,7 @@ Public Module BasicFunc
         End Try
     End Function
     ''' <summary>Lines of a text file (code page, 0 = codepg); Nothing when it cannot be read.</summary>
-    Public Function GetTextFile2Array(fileName As String, Optional cp As Integer = 8) As String()
+    Public Function GetTextFile2Array(fileName As String, Optional cp As Integer = CodePages._Default) As String()
         Try
             Return File.ReadAllLines(fileName, FileEnc(cp))
         Catch ex As Exception
@@ -568,7 +568,7 @@ Public Module BasicFunc
         End Try
     End Function
     ''' <summary>Text file with its lines joined by lineDelim; Nothing when it cannot be read.</summary>
-    Public Function GetTextFile(fileName As String, Optional cp As Integer = 8, Optional b As Boolean = True, Optional lineDelim As String = vbCrLf) As String
+    Public Function GetTextFile(fileName As String, Optional cp As Integer = CodePages._Default, Optional b As Boolean = True, Optional lineDelim As String = vbCrLf) As String
         Dim lines() As String = GetTextFile2Array(fileName, cp)
         Return If(lines Is Nothing, Nothing, String.Join(lineDelim, lines))
     End Function

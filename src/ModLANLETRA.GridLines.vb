@@ -404,7 +404,7 @@ ErrHandler:
                 If clsUpdate.GetUpdate(setupExe, Comment) Then
                     Dim txtComment As String = TempDir & "version.txt"
                     txtComment = clsNetwork.DownloadFile(Comment, txtComment)
-                    Dim response As MsgBoxResult = MsgBox_(mellanoFont, St(214) & vbLf & vbLf & GetTextFile(txtComment, 8, True, vbCrLf), MsgBoxO, MessageBoxButtons.YesNo, " ", MessageBoxIcon.Information)
+                    Dim response As MsgBoxResult = MsgBox_(mellanoFont, St(214) & vbLf & vbLf & GetTextFile(txtComment, CodePages._Default, True, vbCrLf), MsgBoxO, MessageBoxButtons.YesNo, " ", MessageBoxIcon.Information)
                     If response = MsgBoxResult.Yes Then
                         frmDownloadFile.DownloadFileURL = setupExe
                         frmDownloadFile.Show()

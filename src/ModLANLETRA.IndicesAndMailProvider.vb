@@ -394,7 +394,7 @@ err_:
                     PutTextFile(FileName, svstring, False, 0, False)
                 End If
             Else
-                retStr = Split(GetTextFile(FileName, 8, True, vbCrLf), vbCrLf)
+                retStr = Split(GetTextFile(FileName, CodePages._Default, True, vbCrLf), vbCrLf)
             End If
             Return retStr
         Catch ex As Exception

@@ -83,7 +83,7 @@ L0:
 
 
             Dim x As StammPatDataStrk = initStammPatData()
-            line = GetTextFile(StammDatenFile, 8, True, vbCrLf)
+            line = GetTextFile(StammDatenFile, CodePages._Default, True, vbCrLf)
             If IsNothing(line) Then
                 records(0) = x
                 Return records
@@ -143,7 +143,7 @@ L0:
         Dim ret(0) As String
         Dim cnt As Integer
 
-        line = GetTextFile(StammDatenFile, 8, True, vbCrLf)
+        line = GetTextFile(StammDatenFile, CodePages._Default, True, vbCrLf)
         line = GetPartStr(line, "[Keys]", "[", True, False, False, True, 1, False, False, False)
         txt = vbCrLf
         ' The line break is taken from the text: CRLF, else CR, else LF. With none of them, a
@@ -311,7 +311,7 @@ L0:
             If ignoreNetwork Then Return True
 
             Dim s As String
-            s = GetTextFile(TreeViewLockFile, 8, True, vbCrLf)
+            s = GetTextFile(TreeViewLockFile, CodePages._Default, True, vbCrLf)
             ' Ownership is an exact match of the lock file text against the workstation name that
             ' lockNetTreeview writes.
             Return s = Environment.MachineName

@@ -46,7 +46,7 @@ Partial Module ModLANLETRA
             Dim strUri As String = UrlPubKeys + Email
             res = clsNetwork.GetHttpFile(strUri, False, "", 5000, "")
             If FileEx(res) Then
-                ret = GetTextFile(res, 8, True, vbCrLf)
+                ret = GetTextFile(res, CodePages._Default, True, vbCrLf)
                 ' A file with no text counts as a failed lookup, so the backup URL is tried. Only
                 ' a non-empty key is written to the cache.
                 If ret.Length = 0 Then
@@ -54,7 +54,7 @@ Partial Module ModLANLETRA
                     strUri = UrlPubKeysBck + Email
                     res = clsNetwork.GetHttpFile(strUri, False, "", 5000, "")
                     If FileEx(res) Then
-                        ret = GetTextFile(res, 8, True, vbCrLf)
+                        ret = GetTextFile(res, CodePages._Default, True, vbCrLf)
                         If ret.Length > 0 Then WriteToIniFile(myPubKeyFile, Email, "PubKey", ret, 3L, False, "", 0)
                     End If
                 Else

@@ -39,7 +39,7 @@ Partial Module ModLANLETRA
                 encBytesLen = s.Length - 1
                 ' The private key file holds Base64 text that is itself encrypted with the
                 ' module's aesKey. It must decrypt before the RSA session block can be opened.
-                keyBytes = Convert.FromBase64String(GetTextFile(ModLANLETRA.PrivateKeyFile, 8, True, vbCrLf))
+                keyBytes = Convert.FromBase64String(GetTextFile(ModLANLETRA.PrivateKeyFile, CodePages._Default, True, vbCrLf))
                 decrStr = clsCrypto.DecryptStringFromBytes_Aes(keyBytes, aesKey, 256)
                 If decrStr.Length = 0 Then
                     GetPatNameFromMeasurement = St(39)

@@ -262,7 +262,7 @@ ErrExit:
             ' CurrentUser must already be set. A lock file whose content equals CurrentUser is
             ' deleted; a lock held by anyone else stays in place.
             If FileEx(AutoMailImportActive) Then
-                If GetTextFile(AutoMailImportActive, 8, True, vbCrLf) = CurrentUser Then
+                If GetTextFile(AutoMailImportActive, CodePages._Default, True, vbCrLf) = CurrentUser Then
 
                     Kill_(AutoMailImportActive, 3)
                 End If

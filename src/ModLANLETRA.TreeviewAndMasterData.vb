@@ -498,7 +498,7 @@ L0:
         ' An empty number has no key reference to remove and counts as success.
         If cvtNothingStr(KdNr) = "" Then Return True
         Try
-            Dim fC As String = GetTextFile(StammDatenFile, 8, True, vbCrLf)
+            Dim fC As String = GetTextFile(StammDatenFile, CodePages._Default, True, vbCrLf)
             Dim KeySec As String
             Dim SplArray() As String
             Dim i As Integer

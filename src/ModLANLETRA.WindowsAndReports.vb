@@ -335,7 +335,7 @@ Partial Module ModLANLETRA
                     enc_content = clsCrypto.txt2hex(ByteArray2TextString(enc_txt, 1, CodePages.UTF8))
                 End If
                 If FileEx(FiNa) Then
-                    rs = GetTextFile(FiNa, 8, True, vbLf)
+                    rs = GetTextFile(FiNa, CodePages._Default, True, vbLf)
                     rsSplit = Split(rs, vbLf)
                     rs = cvtNothingStr(rsSplit(UBound(rsSplit)))
                     hash0 = Byte2Base64(clsCrypto.CreateSHA256Hash(TextString2ByteArray(rs, CodePages.UTF8)))
@@ -372,7 +372,7 @@ Partial Module ModLANLETRA
         Dim sha As String
         Dim check0 As String
         checkReportBlockchain = False
-        rs = GetTextFile2Array(FiNa, 8)
+        rs = GetTextFile2Array(FiNa, CodePages._Default)
         Try
             i = 0
             sha = ""

@@ -258,7 +258,7 @@ Public Class clsCrypto
             Return False
         End If
         Try
-            XMLLines = GetTextFile2Array(XMLFiNa, 8)
+            XMLLines = GetTextFile2Array(XMLFiNa, CodePages._Default)
             XMLstr = ""
             For f = 0 To UBound(XMLLines)
                 If InStr(XMLLines(f), "<!--signature:", CompareMethod.Text) > 0 Then
@@ -270,7 +270,7 @@ Public Class clsCrypto
             If GefundeneTags = False Then
                 addXMLComment(XMLFiNa, "signature:")
                 XMLstr = XMLstr & "<!--signature:-->" & vbCrLf
-                XMLLines = GetTextFile2Array(XMLFiNa, 8)
+                XMLLines = GetTextFile2Array(XMLFiNa, CodePages._Default)
             End If
             XMLstr = XMLstr.Trim(vbCr)
             Dim hash As Byte()
@@ -310,7 +310,7 @@ Public Class clsCrypto
         org = ""
         zeile = ""
         i = 0
-        AlleZeile = GetTextFile2Array(XMLFina, 8)
+        AlleZeile = GetTextFile2Array(XMLFina, CodePages._Default)
         stt = Now.Ticks
         If Not AlleZeile Is Nothing Then
             sign = ""
