@@ -362,7 +362,7 @@ ErrorHandler:
 
         cDT = Environment.UserDomainName
 
-        dateien = GetSubFiles(MyDocFolder, "*" + cDT + "*.akf", 0, True)
+        dateien = GetSubFiles(MyDocFolder, "*" + cDT + "*.akf", FilesOrDirs.Files, True)
 
         ReDim mFiles(dateien.Length - 1)
         For i = 0 To dateien.Length - 1
